@@ -1,0 +1,7 @@
+Class DrawingDoc
+    Inherits Document
+
+    Sub New(ByVal dUid As Long)
+        MyBase.New(dUid)
+    End Sub
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Interaction logic for ReserveProjectNumbers.xaml
+''' </summary>
+Public Class ReserveProjectNumbers
+End Class
