@@ -1,4 +1,4 @@
-using SharedCode;
+using static SharedCode;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -7,7 +7,7 @@ using System.Reflection;
 /// <summary>
 /// Virtual Class for all AssemblyResolvers derived from it
 /// </summary>
-abstract class AssemblyResolver
+public abstract class AssemblyResolver
 {
     public abstract string FileNameNoExt { get; }
     public abstract string FileExt { get; }

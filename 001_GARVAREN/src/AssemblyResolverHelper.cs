@@ -1,7 +1,8 @@
-using SharedCode;
+using static SharedCode;
 using System;
 using System.IO;
 using System.Reflection;
+using GARVAREN.Common;
 
 /// <summary>
 /// Helper for Resolving certain Assemblies that the exe may not see.

@@ -1,6 +1,6 @@
 using System;
 using System.ComponentModel;
-using SharedCode;
+using static SharedCode;
 using System.Reflection;
 
 /// <summary>

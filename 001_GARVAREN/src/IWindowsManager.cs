@@ -1,6 +1,5 @@
 using System.Windows;
-using ValteVel;
-using SharedCode;
+using static SharedCode;
 
 public interface IWindowsManager
 {

@@ -56,6 +56,25 @@ public class SharedCode
             isInitialized = true;
         }
     }
+
+    /// <summary>
+    /// Every public member of an application calls this first. It makes the named application
+    /// current for the logger and the window positions, as a read of Log from that application's
+    /// assembly does, and initializes an application that has not been initialized yet.
+    /// </summary>
+    public static void SetApplication(string ApplicationName)
+    {
+        if (AppIsInitialized(ApplicationName) == false)
+        {
+            Initialize(ApplicationName);
+        }
+        else if (AppName != ApplicationName.ToUpper())
+        {
+            AppName = ApplicationName.ToUpper();
+            _log = AllLogs[AppName];
+            (_winPositions as WindowsManager).SetCurrentWindowPositions(AppName);
+        }
+    }
     #endregion
 
     #region Private Methods

@@ -444,7 +444,7 @@ public class WindowsManager : IWindowsManager
             }
         }
 
-        SharedCode.Log.TraceEnd(this.GetType().FullName, System.Reflection.MethodBase.GetCurrentMethod().ToString(), thisFileName, returnValue);
+        SharedCode.Log.TraceEnd(this.GetType().FullName, System.Reflection.MethodBase.GetCurrentMethod().ToString(), thisFileName + "|" + returnValue.ToString());
         return returnValue;
     }
     /// <summary>
@@ -493,7 +493,7 @@ public class WindowsManager : IWindowsManager
             SharedCode.Log.WriteError("Unable to delete file: " + thisFileName, this.GetType().FullName, MethodBase.GetCurrentMethod().ToString());
         }
 
-        SharedCode.Log.TraceEnd(this.GetType().FullName, System.Reflection.MethodBase.GetCurrentMethod().ToString(), thisFileName, returnValue);
+        SharedCode.Log.TraceEnd(this.GetType().FullName, System.Reflection.MethodBase.GetCurrentMethod().ToString(), thisFileName + "|" + returnValue.ToString());
         return returnValue;
     }
 }

@@ -1,10 +1,14 @@
+using System;
 using System.IO;
+using System.Reflection;
+using static SharedCode;
 
 namespace GARVAREN.Common
 {
     /// <summary>
     /// Local System.IO operations. Copies mark the new file read-only. Deletes clear that flag
-    /// first, since File.Delete throws on read-only files.
+    /// first, since File.Delete throws on read-only files. Each operation logs exceptions instead
+    /// of throwing and returns whether the disk ends in the requested state.
     /// </summary>
     class FilesNotUsingDbwAclServer
     {
@@ -17,7 +21,17 @@ namespace GARVAREN.Common
             bool returnValue = true;
             if (!FolderExists(fld))
             {
-                System.IO.Directory.CreateDirectory(fld);
+                try
+                {
+                    System.IO.Directory.CreateDirectory(fld);
+                }
+                catch (Exception err)
+                {
+                    Log.WriteError(err, "Unable to create folder: " + fld, "FilesNotUsingDbwAclServer", MethodBase.GetCurrentMethod().ToString());
+                }
+
+                // Re-checked after the attempt so a failure that was only logged still reports
+                // false.
                 if (!FolderExists(fld))
                 {
                     returnValue = false;
@@ -25,6 +39,10 @@ namespace GARVAREN.Common
             }
             return returnValue;
         }
+        /// <summary>
+        /// With CanOverwrite false and newFile already present, returns false without touching
+        /// either file.
+        /// </summary>
         internal static bool CopyFile(string origFile, string newFile, bool CanOverwrite)
         {
             bool rtnVal = false;
@@ -37,12 +55,24 @@ namespace GARVAREN.Common
                     // skipped and false is returned.
                     if (SharedCode.MyMwPdmApi.FolderExists(dir))
                     {
-                        // If a throw happens, it is the caller's responsibility to catch
-                        File.Copy(origFile, newFile, CanOverwrite);
-                        if (System.IO.File.Exists(newFile))
+                        // An existing (read-only) target is deleted first, so the copy can't fail on it.
+                        if (DeleteFile(newFile))
                         {
-                            SharedCode.MyMwPdmApi.SetReadOnlyFlag(newFile);
-                            rtnVal = true;
+                            try
+                            {
+                                File.Copy(origFile, newFile, CanOverwrite);
+                            }
+                            catch (Exception err)
+                            {
+                                Log.WriteError(err, "Unable to copy file: " + origFile + " to " + newFile, "FilesNotUsingDbwAclServer", MethodBase.GetCurrentMethod().ToString());
+                            }
+                            // Success is judged by newFile existing afterwards, not by the absence
+                            // of an exception.
+                            if (System.IO.File.Exists(newFile))
+                            {
+                                SharedCode.MyMwPdmApi.SetReadOnlyFlag(newFile);
+                                rtnVal = true;
+                            }
                         }
                     }
                 }
@@ -59,8 +89,16 @@ namespace GARVAREN.Common
             if (returnValue)
             {
                 SharedCode.MyMwPdmApi.RemoveReadOnlyFlag(file);
-                // If a throw happens, it is the caller's responsibility to catch
-                System.IO.File.Delete(file);
+                try
+                {
+                    System.IO.File.Delete(file);
+                }
+                catch (Exception err)
+                {
+                    Log.WriteError(err, "Unable to delete file: " + file, "FilesNotUsingDbwAclServer", MethodBase.GetCurrentMethod().ToString());
+                }
+                // Success is re-checked on disk rather than trusted from File.Delete, so a logged
+                // failure yields false.
                 returnValue = SharedCode.MyMwPdmApi.FileExists(file);
             }
             return !(returnValue);

@@ -6,11 +6,11 @@ using NLog;
 using NLog.Config;
 using NLog.Layouts;
 using NLog.Targets;
-using SharedCode;
+using static SharedCode;
 
 namespace GARVAREN.Common
 {
-    public class GARVAREN_Logger_NLOG: SharedCode.ILogger
+    public class GARVAREN_Logger_NLOG: ILogger
     {
         private int defaultLogDays = 7;
         public const int minLogDays = 1;

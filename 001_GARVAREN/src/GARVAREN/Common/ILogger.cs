@@ -1,10 +1,9 @@
 using System;
 using System.IO.Compression;
-using ValteVel;
 using NLog;
 using NLog.Targets;
 using NLog.Targets.Wrappers;
-using SharedCode;  //  leave this reference in!
+using static SharedCode;  //  leave this reference in!
 
 namespace GARVAREN.Common
 {

@@ -1,8 +1,6 @@
 using System.Collections.Generic;
 namespace GARVAREN.Common
 {
-    namespace GARVAREN.Common
-    {
 
         /// <summary>
         /// Resolves the NLog library from the shared install folder rather than shipping it
@@ -54,5 +52,18 @@ namespace GARVAREN.Common
 
 
         }
-    }
+
+        /// <summary>
+        /// Resolves the DBWorks shared components from the same fixed install folder as the PDM
+        /// API library.
+        /// </summary>
+        class DBWSharedComponents_AsmResolver : AssemblyResolver
+        {
+            public override string FileNameNoExt { get { return "DbwSharedComponents"; } }
+            public override string FileExt { get { return ".dll"; } }
+            public override List<string> PossibleFolders
+            {
+                get { return new List<string>() { @"C:\Program Files (x86)\Common Files\Dalderio\Shared" }; }
+            }
+        }
 }
