@@ -49,17 +49,18 @@ public static class SharedCodeFixture
 
     /// <summary>
     /// Points both data sources at new databases: the main one from the host's and the add-in's
-    /// scripts plus the given ones (relative to the test's folder), DBWCust from its script.
+    /// scripts, then mainSql; DBWCust from its script, then custSql.
     /// </summary>
-    public static void NewDatabase(params string[] mainScripts)
+    public static void NewDatabase(string mainSql = "", string custSql = "")
     {
-        string name = Guid.NewGuid().ToString("N");
-        List<string> main = new List<string> { Path.Combine(Scripts, "Host.sql"), Path.Combine(Scripts, "SelnoTix.sql") };
-        foreach (string script in mainScripts) main.Add(Path.Combine(Folder, script));
+        string name = Path.Combine(Folder, Guid.NewGuid().ToString("N"));
+        File.WriteAllText(name + "-main.sql", mainSql);
+        File.WriteAllText(name + "-cust.sql", custSql);
         File.WriteAllLines(Path.Combine(Folder, "odbc.ini"), new[]
         {
-            "[DBWorks]", "Database=" + name + "-main.db", "Setup=" + string.Join(";", main),
-            "[DBWCust]", "Database=" + name + "-cust.db", "Setup=" + Path.Combine(Scripts, "DBWCust.sql"),
+            "[DBWorks]", "Database=" + name + "-main.db",
+            "Setup=" + Path.Combine(Scripts, "Host.sql") + ";" + Path.Combine(Scripts, "SelnoTix.sql") + ";" + name + "-main.sql",
+            "[DBWCust]", "Database=" + name + "-cust.db", "Setup=" + Path.Combine(Scripts, "DBWCust.sql") + ";" + name + "-cust.sql",
         });
     }
 }

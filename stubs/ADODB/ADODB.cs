@@ -60,14 +60,20 @@ namespace ADODB
             bool create = !File.Exists(file) && setup != "";
             Sqlite = new SqliteConnection("Data Source=" + file + ";Version=3;FailIfMissing=" + (!create).ToString());
             Sqlite.Open();
-            if (create)
+            try
             {
-                foreach (string script in setup.Split(';'))
+                foreach (string script in create ? setup.Split(';') : new string[0])
                 {
                     Command cmd = new Command { ActiveConnection = this };
                     cmd.CommandText = File.ReadAllText(Path.Combine(Path.GetDirectoryName(Path.GetFullPath(ini)), script.Trim()));
                     cmd.Execute();
                 }
+            }
+            catch
+            {
+                Close();
+                File.Delete(file);
+                throw;
             }
             using (SqliteCommand cmd = new SqliteCommand(
                 "CREATE TEMP VIEW INFORMATION_SCHEMA_TABLES AS SELECT name COLLATE NOCASE AS TABLE_NAME, 'BASE TABLE' AS TABLE_TYPE " +
@@ -260,15 +266,18 @@ namespace ADODB
             return res;
         }
 
-        /// <summary>The text with the inside of every quoted literal blanked out.</summary>
+        /// <summary>The text with the inside of every quoted literal and every -- comment blanked out.</summary>
         private static string Mask(string sql)
         {
             StringBuilder sb = new StringBuilder(sql);
             bool inLiteral = false;
+            bool inComment = false;
             for (int i = 0; i < sql.Length; i++)
             {
-                if (sql[i] == '\'') inLiteral = !inLiteral;
-                else if (inLiteral) sb[i] = ' ';
+                if (inComment) inComment = sql[i] != '\n';
+                else if (!inLiteral && sql[i] == '-' && i + 1 < sql.Length && sql[i + 1] == '-') inComment = true;
+                else if (sql[i] == '\'') inLiteral = !inLiteral;
+                if ((inLiteral && sql[i] != '\'') || inComment) sb[i] = ' ';
             }
             return sb.ToString();
         }
@@ -331,7 +340,7 @@ namespace ADODB
             sql = Replace(sql, @"\bISNULL\s*\(", m => "IFNULL(");
             sql = Replace(sql, @"\bGETDATE\s*\(\s*\)", m => "datetime('now', 'localtime')");
             sql = Replace(sql, @"\bCOLLATE\s+\w+", m => "COLLATE NOCASE");
-            if (Regex.IsMatch(sql, @"^\s*(CREATE|ALTER)\s+TABLE\b", Options))
+            if (Regex.IsMatch(Mask(sql), @"^\s*(CREATE|ALTER)\s+TABLE\b", Options))
             {
                 sql = Replace(sql, @"\bINT(EGER)?\s+IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?(\s+NOT\s+NULL)?\s+PRIMARY\s+KEY\b", m => "INTEGER PRIMARY KEY AUTOINCREMENT");
                 sql = Replace(sql, @"\(\s*MAX\s*\)", m => "");
