@@ -1934,7 +1934,7 @@ public class DaldeRioPDMApi
         return retVal;
 
     }
-    public bool CallCommandShell(string cmd, string[] parameters)
+    public bool CallCommandShell(string cmd, params string[] parameters)
     {
         Dictionary<string, string> retVals;
         return this.CallCommandShell(cmd, parameters, null,out retVals);

@@ -9,6 +9,7 @@ Friend Class AutoNumberBinder
     Implements ITopLevelObject
     Implements System.ComponentModel.INotifyPropertyChanged
     Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
+    Public Event Changed As EventHandler Implements ITopLevelObject.Changed
     Public Sub OnPropertyChanged(ByVal PropertyName As String)
         RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(PropertyName))
     End Sub

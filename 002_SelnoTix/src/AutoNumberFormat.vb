@@ -25,7 +25,7 @@ Friend Class AutoNumberFormat
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Property Id() As Int64
+    Public Property Id() As Int64 Implements ITopLevelObject.ID
         Get
             Return _id
         End Get
@@ -64,7 +64,7 @@ Friend Class AutoNumberFormat
     ''' <summary>
     ''' name of the number assignment type
     ''' </summary>
-    Public Property Name() As String
+    Public Property Name() As String Implements ITopLevelObject.name
         Get
             Return _name
         End Get
@@ -91,7 +91,7 @@ Friend Class AutoNumberFormat
     ''' if true then the type is autonumbered, if false then just
     ''' shows up as a link to a part number in a folder
     ''' </summary>
-    Public Property IsFormat() As Boolean
+    Public Property IsFormat() As Boolean Implements ITopLevelObject.IsFormat
         Get
             Return _isFormat
         End Get
@@ -104,7 +104,7 @@ Friend Class AutoNumberFormat
     ''' <summary>
     ''' true for componets linked to a binder
     ''' </summary>
-    Public Property IsBinder() As Boolean
+    Public Property IsBinder() As Boolean Implements ITopLevelObject.IsBinder
         Get
             Return _isBinder
         End Get
@@ -253,8 +253,8 @@ Friend Class AutoNumberFormat
                 _numberVal = value
                 OnPropertyChanged("NumberVal")
                 If Loaded Then
-                    LoadExampleInfo(Me, "")
-                    ResetDrawingExamples(Me)
+                    UtilityMethods.LoadExampleInfo(Me, "")
+                    UtilityMethods.ResetDrawingExamples(Me)
                     UnsavedChanges = True
                 End If
             End If 'If _numberVal <> value And value >= 0
@@ -769,7 +769,7 @@ Friend Class AutoNumberFormat
                 OnPropertyChanged("ConfigurationPrefix")
                 ' The preview is refreshed whether or not Loaded is set, so it matches the prefix
                 ' as loaded.
-                ResetConfigPreview(Me)
+                UtilityMethods.ResetConfigPreview(Me)
                 If Loaded Then
 
 
@@ -804,7 +804,7 @@ Friend Class AutoNumberFormat
                 OnPropertyChanged("ConfigurationSuffix")
                 ' The preview is refreshed whether or not Loaded is set, so it matches the suffix
                 ' as loaded.
-                ResetConfigPreview(Me)
+                UtilityMethods.ResetConfigPreview(Me)
                 If Loaded Then
 
 
@@ -1367,7 +1367,7 @@ Friend Class AutoNumberFormat
             'if there is no drawing then return
             'one
             If _exampleFirstDrawing = "" Then
-                ResetDrawingExamples(Me)
+                UtilityMethods.ResetDrawingExamples(Me)
             End If
             Return _exampleFirstDrawing
 
@@ -1388,7 +1388,7 @@ Friend Class AutoNumberFormat
             'if there is no drawing then return
             'one
             If _exampleSecondDrawing = "" Then
-                ResetDrawingExamples(Me)
+                UtilityMethods.ResetDrawingExamples(Me)
             End If
             Return _exampleSecondDrawing
 
@@ -1410,7 +1410,7 @@ Friend Class AutoNumberFormat
             'if there is no drawing then return
             'one
             If _exampleOnlyDrawing = "" Then
-                ResetDrawingExamples(Me)
+                UtilityMethods.ResetDrawingExamples(Me)
             End If
             Return _exampleOnlyDrawing
 

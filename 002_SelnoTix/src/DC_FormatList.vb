@@ -39,12 +39,12 @@ Friend Class DC_FormatList
         End Set
     End Property
     Private Property _myBackgroundProcessor As New BackgroundProcessing(Me)
-    Public ReadOnly Property MyBackgroundProcessor As BackgroundProcessing Implements IBackgroundWorkerHelper.MyBackgroundProcessor
+    Public ReadOnly Property MyBackgroundProcessor As BackgroundProcessing
         Get
             Return _myBackgroundProcessor
         End Get
     End Property
-    Public Sub StartBackgroundLoad() Implements IBackgroundWorkerHelper.StartBackgroundLoad
+    Public Sub StartBackgroundLoad()
         SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         MyBackgroundProcessor.StartProcessing("Loading", "Please wait", "", -1, "", -2, "")
     End Sub

@@ -9,7 +9,7 @@ MustInherit Class Document
     End Sub
 
     Private Property _unique_id As Long = 0
-    Property Unique_Id As Long
+    Property Unique_Id As Long Implements IDocument.Unique_Id
         Get
             Return _unique_id
         End Get
@@ -22,7 +22,7 @@ MustInherit Class Document
     End Property
 
     Private Property _state As DocState = DocState.Unknown
-    Property State As DocState
+    Property State As DocState Implements IDocument.State
         Get
             Return _state
         End Get
@@ -35,7 +35,7 @@ MustInherit Class Document
     End Property
 
     Private Property _revision As String = ""
-    Property Revision As String
+    Property Revision As String Implements IDocument.Revision
         Get
             Return _revision
         End Get
@@ -46,7 +46,7 @@ MustInherit Class Document
     End Property
 
     Private Property _fileName As String = ""
-    Property FileName As String
+    Property FileName As String Implements IDocument.FileName
         Get
             Return _fileName
         End Get
@@ -57,7 +57,7 @@ MustInherit Class Document
     End Property
 
     Private Property _checkedOutBy As String = ""
-    Property CheckedOutBy As String
+    Property CheckedOutBy As String Implements IDocument.CheckedOutBy
         Get
             Return _checkedOutBy
         End Get
@@ -68,7 +68,7 @@ MustInherit Class Document
     End Property
 
     Private Property _sState As String = ""
-    Property SState As String
+    Property SState As String Implements IDocument.SState
         Get
             Return _sState
         End Get

@@ -132,6 +132,15 @@ Public Class GlobalOpts
     ''' </summary>
     Public Property FormatFilters As Collection = New Collection
 
+    ''' <summary>
+    ''' Where a drawing's part number comes from; the values of DrawingPartNumberOption.
+    ''' </summary>
+    Public Enum eDrawingPartNumberOption
+        FromID = 0
+        FromFileName = 1
+        FromPrompt = 2
+    End Enum
+
     Private Property _DrawingPartNumberOption As Short = 0
     Public Property DrawingPartNumberOption As Short
         Get

@@ -285,7 +285,7 @@ Partial Public Class Options
 
         ' A new AdvancedFilter replaces the previous one each time the overlay opens, starting
         ' with one filter added.
-        Dim newAF As New AdvancedFilter(Localizer.DocTable, Localizer.IdField)
+        Dim newAF As New AdvancedFilter(SharedCode.Localizer.DocTable, SharedCode.Localizer.IdField)
         gridAFSub.Children.Add(newAF)
         newAF.AddNewFilter()
 

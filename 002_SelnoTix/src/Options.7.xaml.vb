@@ -13,7 +13,7 @@ Partial Public Class Options
     ''' </summary>
     Private Sub RefreshDupFormatsDataGrid()
         'refresh the data grid to get the new list of duplicate formats
-        Dim DupFormatsCon As Object, DupFormatsRec As Object, DupFormatsDa As Data.OleDb.OleDbDataAdapter, _
+        Dim DupFormatsCon As Object, DupFormatsRec As Object, DupFormatsDa As System.Data.OleDb.OleDbDataAdapter, _
             DupFormatsDt As DataTable
         Try
             DupFormatsCon = CreateObject("ADODB.Connection")
@@ -43,7 +43,7 @@ Partial Public Class Options
             Exit Sub
         End Try
         Try
-            DupFormatsDa = New Data.OleDb.OleDbDataAdapter
+            DupFormatsDa = New System.Data.OleDb.OleDbDataAdapter
         Catch ex As Exception
             DupFormatsRec.Close()
             DupFormatsCon.Close()
@@ -54,7 +54,7 @@ Partial Public Class Options
             Exit Sub
         End Try
         Try
-            DupFormatsDt = New Data.DataTable
+            DupFormatsDt = New System.Data.DataTable
         Catch ex As Exception
             DupFormatsDa = Nothing
             DupFormatsRec.Close()
@@ -200,7 +200,7 @@ Partial Public Class Options
     ''' </summary>
     Private Sub Options_Closed(sender As Object, e As System.EventArgs) Handles Me.Closed
         Application.MyGlobalOpts.SaveOptions()
-        SaveWindowPosition(Me)
+        WinPositions.SaveWindowPosition(Me)
     End Sub
 
     ''' <summary>

@@ -7,6 +7,14 @@ Imports SharedCode
 ''' </summary>
 Friend Class ReplaceDwgDialog
 
+    ''' <summary>
+    ''' What the host is told to do with the drawing.
+    ''' </summary>
+    Friend Enum ValueToReturn
+        NoValue = 0
+        ReplaceDwg = 1
+        KeepDwg = 2
+    End Enum
 
     Friend Property vModel As New ReplaceDwg
     Friend Property ReturnValue As Short = ValueToReturn.NoValue

@@ -990,7 +990,7 @@ Friend Class UtilityMethods
                         Try
                             ' If formatting fails, the plain number is used and the error is
                             ' logged, so a bad pattern still yields a path.
-                            tmpCreatedFld = Format(frm.FolderNumber, tmpFormattingPattern)
+                            tmpCreatedFld = Strings.Format(frm.FolderNumber, tmpFormattingPattern)
                         Catch ex As Exception
                             tmpCreatedFld = frm.FolderNumber
                             Log.WriteError("Format(" & frm.Id.ToString & ") could not format: " & frm.FolderNumber.ToString & ", " & tmpFormattingPattern, ex, "UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString)
@@ -1028,7 +1028,7 @@ Friend Class UtilityMethods
                             tmpCreatedFld = tmpCreatePath
                         Else
                             Try
-                                tmpCreatedFld = Format(tmpCreatePath, tmpFormattingPattern)
+                                tmpCreatedFld = Strings.Format(tmpCreatePath, tmpFormattingPattern)
                             Catch ex As Exception
                                 tmpCreatedFld = tmpCreatePath
                                 Log.WriteError("Format(" & frm.Id.ToString & ") could not format: " & frm.FolderNumber.ToString & ", " & tmpFormattingPattern, ex, "UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString)
@@ -1085,7 +1085,7 @@ Friend Class UtilityMethods
                 tmpFormattingPattern = Replace(tmpFormattingPattern, "*", "#")
 
                 Try
-                    tmpCreatedFld = Format(Convert.ToInt64(tmpFrmNumString), tmpFormattingPattern)
+                    tmpCreatedFld = Strings.Format(Convert.ToInt64(tmpFrmNumString), tmpFormattingPattern)
                 Catch ex As Exception
                     tmpCreatedFld = tmpFrmNumString
                     Log.WriteError("Format(" & frm.Id.ToString & ") could not format: " & tmpFrmNumString.ToString & ", " & tmpFormattingPattern, ex, "UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString)
@@ -1247,7 +1247,7 @@ Friend Class UtilityMethods
                         tmpCreatedFld = frm.FolderNumber
                     Else
                         Try
-                            tmpCreatedFld = Format(frm.FolderNumber, tmpFormattingPattern)
+                            tmpCreatedFld = Strings.Format(frm.FolderNumber, tmpFormattingPattern)
                         Catch ex As Exception
                             tmpCreatedFld = frm.FolderNumber
                             Log.WriteError("Format(" & frm.Id.ToString & ") could not format: " & frm.FolderNumber.ToString & ", " & tmpFormattingPattern, ex, "UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString)
@@ -1268,7 +1268,7 @@ Friend Class UtilityMethods
                             tmpCreatedFld = tmpCreatePath
                         Else
                             Try
-                                tmpCreatedFld = Format(frm.FolderNumber, tmpFormattingPattern)
+                                tmpCreatedFld = Strings.Format(frm.FolderNumber, tmpFormattingPattern)
                             Catch ex As Exception
                                 tmpCreatedFld = frm.FolderNumber
                                 Log.WriteError("Format(" & frm.Id.ToString & ") could not format: " & frm.FolderNumber.ToString & ", " & tmpFormattingPattern, ex, "UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString)
@@ -1307,7 +1307,7 @@ Friend Class UtilityMethods
 
 
                 Try
-                    tmpCreatedFld = Format(Convert.ToInt32(tmpFrmNumString), tmpFormattingPattern)
+                    tmpCreatedFld = Strings.Format(Convert.ToInt32(tmpFrmNumString), tmpFormattingPattern)
                 Catch ex As Exception
                     tmpCreatedFld = tmpFrmNumString
                     Log.WriteError("Format(" & frm.Id.ToString & ") could not format: " & tmpFrmNumString.ToString & ", " & tmpFormattingPattern, ex, "UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString)
@@ -1536,6 +1536,15 @@ Friend Class UtilityMethods
 
         Log.TraceEnd("UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString, frm.Id & "|" & nVal.ToString)
     End Sub
+    ''' <summary>
+    ''' The drawings (type D) whose file has the extension ext (with its dot), by ID: unique id, ID,
+    ''' description, revision, file name and folder.
+    ''' </summary>
+    Friend Shared Function GetOtherCadDrawings(ext As String) As DataTable
+        Dim sql As String = String.Format("SELECT {0}, {1}, {2}, {3}, {4}, {5} FROM {6} WHERE {7} = 'D' AND {4} LIKE ? ORDER BY {1}",
+            Localizer.UidField, Localizer.IdField, Localizer.Description, Localizer.RevField, Localizer.FileNameField, Localizer.FileDirectoryField, Localizer.DocTable, Localizer.TField)
+        Return DBConnection.GetDataTable(sql, MyMwPdmApi.ConnStr, "%" & ext)
+    End Function
     ''' <summary>
     ''' Reads state, revision, file name and checked-out user in four separate lookups. The state
     ''' text is matched case-insensitively against the localized names, and anything unmatched
@@ -2132,7 +2141,7 @@ Friend Class UtilityMethods
         Dim tmpFormattingPattern As String = GeneralLibrary.RemoveCharactersInString(aFormat, {"|", "\", "/", ":", "?", "<", ">"})
         tmpFormattingPattern = Replace(tmpFormattingPattern, "*", "#")
         Try
-            partNumb = Format(aNumber + 1, tmpFormattingPattern)
+            partNumb = Strings.Format(aNumber + 1, tmpFormattingPattern)
         Catch ex As Exception
             Log.WriteError(String.Format("Format({0}) could not format: ", aFormat) & (aNumber + 1).ToString & ", " & tmpFormattingPattern, ex, "UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString)
             partNumb = (aNumber + 1).ToString

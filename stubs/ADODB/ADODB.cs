@@ -127,20 +127,31 @@ namespace ADODB
         /// <summary>Runs the query (or batch); the first statement that returns columns gives the records.</summary>
         public void Open(object Source, object ActiveConnection)
         {
-            SqliteConnection cn = ((Connection)ActiveConnection).Sqlite;
-            foreach (string statement in TSql.Statements(Convert.ToString(Source)))
+            Run(Convert.ToString(Source), ((Connection)ActiveConnection).Sqlite, new Parameters());
+        }
+
+        internal void Run(string batch, SqliteConnection cn, Parameters parameters)
+        {
+            int next = 0;
+            foreach (string statement in TSql.Statements(batch))
             {
                 using (SqliteCommand cmd = new SqliteCommand(statement, cn))
-                using (SqliteDataReader reader = cmd.ExecuteReader())
                 {
-                    if (names != null || reader.FieldCount == 0) continue;
-                    names = new string[reader.FieldCount];
-                    for (int i = 0; i < names.Length; i++) names[i] = reader.GetName(i);
-                    while (reader.Read())
+                    foreach (char c in TSql.Mask(statement))
                     {
-                        object[] values = new object[names.Length];
-                        reader.GetValues(values);
-                        rows.Add(values);
+                        if (c == '?') cmd.Parameters.Add(new SqliteParameter { Value = parameters[next++].Value });
+                    }
+                    using (SqliteDataReader reader = cmd.ExecuteReader())
+                    {
+                        if (names != null || reader.FieldCount == 0) continue;
+                        names = new string[reader.FieldCount];
+                        for (int i = 0; i < names.Length; i++) names[i] = reader.GetName(i);
+                        while (reader.Read())
+                        {
+                            object[] values = new object[names.Length];
+                            reader.GetValues(values);
+                            rows.Add(values);
+                        }
                     }
                 }
             }
@@ -214,19 +225,33 @@ namespace ADODB
     {
         public object ActiveConnection { get; set; }
         public string CommandText { get; set; }
+        public Parameters Parameters { get; } = new Parameters();
 
-        public object Execute()
+        public Parameter CreateParameter(string Name, int Type, int Direction, int Size, object Value)
         {
-            SqliteConnection cn = ((Connection)ActiveConnection).Sqlite;
-            foreach (string statement in TSql.Statements(CommandText))
-            {
-                using (SqliteCommand cmd = new SqliteCommand(statement, cn))
-                {
-                    cmd.ExecuteNonQuery();
-                }
-            }
-            return null;
+            return new Parameter { Value = Value };
         }
+
+        /// <summary>
+        /// Runs every statement; the parameters fill the statements' ? marks in order. Returns the
+        /// records of the first statement that gives columns, as an open recordset.
+        /// </summary>
+        public Recordset Execute()
+        {
+            Recordset rs = new Recordset();
+            rs.Run(CommandText, ((Connection)ActiveConnection).Sqlite, Parameters);
+            return rs;
+        }
+    }
+
+    public class Parameters : List<Parameter>
+    {
+        public void Append(Parameter parameter) { Add(parameter); }
+    }
+
+    public class Parameter
+    {
+        public object Value { get; set; }
     }
 
     /// <summary>
@@ -267,7 +292,7 @@ namespace ADODB
         }
 
         /// <summary>The text with the inside of every quoted literal and every -- comment blanked out.</summary>
-        private static string Mask(string sql)
+        internal static string Mask(string sql)
         {
             StringBuilder sb = new StringBuilder(sql);
             bool inLiteral = false;
