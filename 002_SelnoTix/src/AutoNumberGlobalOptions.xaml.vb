@@ -33,7 +33,7 @@ Partial Friend Class AutoNumberGlobalOptions
         OnRemoveSelectedFormat(e)
     End Sub
 
-    Private Sub btnRootFolder_Click(sender As Object, e As System.Windows.RoutedEventArgs) Handles btnRootFolder.Click
+    Private Sub btnRootFolder_Click(sender As Object, e As System.Windows.RoutedEventArgs)
         Log.TraceStart(Me.GetType().FullName, Reflection.MethodBase.GetCurrentMethod.ToString, "")
         ' DataContext must be a DC_Options, or the cast throws.
         Dim dc = DirectCast(Me.DataContext, DC_Options)

@@ -207,6 +207,7 @@ Partial Class AutoNumberOptions
                 AddHandler ucGlobalOptions.btnDownFilter.Click, AddressOf btnAdwDownFormatFilter_Click
                 AddHandler ucGlobalOptions.RemoveSelectedFormat, AddressOf btnAdwRemoveFormatFilter_Click
                 AddHandler ucGlobalOptions.ShowAdvancedFilter, AddressOf btnAdwShowAddFormatAdvancedFilter_Click
+                AddHandler ucGlobalOptions.btnRootFolder.Click, AddressOf btnGlobalOptsRootFolder_Click
 
                 AddHandler vModel.GlobalOptions.PropertyChanged, AddressOf GlobalOptionsPropertyChanged
 

@@ -304,7 +304,7 @@ Partial Public Class Options
                 If TempTab.Header.ToString.ToUpper <> CurrentRibbonTab.ToUpper Then
                     Log.Write("Selected Ribbon: " & TempTab.Header.ToString.ToUpper)
                     Select Case TempTab.Header.ToString.ToUpper
-                        Case Is = "FORMATS"
+                        Case Is = "FORMAT OPTIONS"
                             ' The Global Options tab hides the tree and Save All and fills
                             ' gridProperties, so leaving it restores them.
                             If CurrentRibbonTab.ToUpper = "GLOBAL OPTIONS" Then
@@ -326,7 +326,7 @@ Partial Public Class Options
                             End If
 
 
-                        Case Is = "BINDERS"
+                        Case Is = "BINDER OPTIONS"
                             If CurrentRibbonTab.ToUpper = "GLOBAL OPTIONS" Then
                                 treeMain.Visibility = System.Windows.Visibility.Visible
                                 btnSaveAll.Visibility = System.Windows.Visibility.Visible

@@ -10,16 +10,16 @@ Partial Public Class Options
     ''' indexes start at 1. Because the property is public, the whole collection can be replaced
     ''' from outside this window.
     ''' </summary>
-    Public Property FormatsWithoutBinders As Collection
+    Public Property FormatsWithoutBinders As New Collection
 
-    Public Property AllBinders As Collection
+    Public Property AllBinders As New Collection
 
     ''' <summary>
     ''' Auto-implemented properties get a hidden backing field named with a leading underscore, such
     ''' as _CurrentRibbonTab. A new field or property must not reuse one of those names, or the
     ''' class will not compile.
     ''' </summary>
-    Private Property CurrentRibbonTab As String
+    Private Property CurrentRibbonTab As String = ""
 
     Private Property CloseWithoutChecking As Boolean
 
