@@ -100,7 +100,7 @@ Friend Class ReplaceDwgDialog
         btnContinue3.IsDefault = 0
         btnCancel3.IsCancel = 0
         gridOutOfSync.IsEnabled = False
-        gridOutOfSync.Visibility = Visibility.Visible
+        gridOutOfSync.Visibility = Visibility.Collapsed
     End Sub
     Private Sub ShowProgressGrid()
         gridLoad.IsEnabled = True

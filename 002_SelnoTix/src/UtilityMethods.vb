@@ -1548,7 +1548,7 @@ Friend Class UtilityMethods
     ''' <summary>
     ''' Reads state, revision, file name and checked-out user in four separate lookups. The state
     ''' text is matched case-insensitively against the localized names, and anything unmatched
-    ''' becomes Unknown.
+    ''' becomes Invalid.
     ''' </summary>
     Friend Shared Sub LoadAllProperties(doc As IDocument)
         doc.SState = DBConnection.GetDocumentValue(doc.Unique_Id, Localizer.StateField)
@@ -1568,7 +1568,7 @@ Friend Class UtilityMethods
             Case Localizer.ObsoleteState.ToUpper
                 doc.State = DocState.Obsolete
             Case Else
-                doc.State = DocState.Unknown
+                doc.State = DocState.Invalid
         End Select
     End Sub
     Friend Shared Sub LoadRevision(doc As IDocument)
@@ -1593,7 +1593,7 @@ Friend Class UtilityMethods
             Case Localizer.ObsoleteState.ToUpper
                 doc.State = DocState.Obsolete
             Case Else
-                doc.State = DocState.Unknown
+                doc.State = DocState.Invalid
         End Select
     End Sub
     ''' <summary>
