@@ -1347,7 +1347,7 @@ Public Class Application
             SharedCode.Log.WriteError(ex, String.Format("Unable to create zip file {0}", ansAsZipFileName), logSource, Reflection.MethodBase.GetCurrentMethod.ToString)
         End Try
         Try
-            System.IO.Directory.Delete(copyToDir)
+            System.IO.Directory.Delete(copyToDir, True)
         Catch ex As Exception
             SharedCode.Log.WriteError(ex, String.Format("Unable to delete folder {0}", copyToDir), logSource, Reflection.MethodBase.GetCurrentMethod.ToString)
         End Try

@@ -114,8 +114,8 @@ Public Class ChangeNumber
         Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, "")
         ' An ID of only spaces counts as empty, and the dialog stays open.
         If MyId.Trim = "" Then
-            txtId.Text = ("Please enter an ID!")
-            txtId.Foreground = Brushes.Red
+            txtId.ToolTip = ("Please enter an ID!")
+            txtId.BorderBrush = Brushes.Red
         Else
             ' This is the only place UserCanceled becomes False.
             UserCanceled = False
