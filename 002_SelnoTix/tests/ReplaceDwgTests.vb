@@ -61,4 +61,12 @@ Public Class ReplaceDwgTests
         Assert.Equal({"IncrementRevisionState|1", "CheckOut|2|NOOPEN"}, SentCommands())
         Assert.Equal("", SharedCode.MyMwPdmApi.GetOption("NO_INPUT_ON_CHECKOUT"))
     End Sub
+    <Fact>
+    Public Sub OtherCadDrawingsAreTheDrawingsWithThatExtension()
+        SharedCodeFixture.NewDatabase("INSERT INTO DOCUMENT (ID, T, FILE_NAME) VALUES ('200', 'D', '200.dwg'), ('100', 'D', '100.DWG'), ('300', 'D', '300.SLDDRW'), ('400', 'P', '400.DWG')")
+
+        Dim drawings = UtilityMethods.GetOtherCadDrawings(".DWG")
+
+        Assert.Equal({"100", "200"}, drawings.Rows.Cast(Of DataRow).Select(Function(r) r("ID").ToString).ToArray)
+    End Sub
 End Class
