@@ -225,13 +225,13 @@ Friend Class DC_Options
     ''' </summary>
     Private Sub LoadChildCategories(cat As AutoNumberCategory)
         Dim children As New ObservableCollection(Of AutoNumberCategory)
-        Dim sql As String = "SELECT DISTINCT(ID), NAME, SUBTREE FROM TblCategories where parent =  " & cat.Id & " AND ID <> " & cat.Id & " ORDER BY NAME"
-        For Each r As DataRow In SharedCode.DBConnection.GetDataTable(sql, SharedCode.MyMwPdmApi.DbwCustConnStr).Rows
+        Dim sql As String = "SELECT DISTINCT(ID), NAME, SUBTREE FROM TblCategories where parent = ? AND ID <> ? ORDER BY NAME"
+        For Each r As DataRow In SharedCode.DBConnection.GetDataTable(sql, SharedCode.MyMwPdmApi.DbwCustConnStr, cat.Id, cat.Id).Rows
             NewCategory(children, r, cat)
         Next
         If cat.SubTree > 0 Then
-            sql = "SELECT DISTINCT(ID), NAME, SUBTREE FROM TblCategories where parent = (select id from TblCategories where isSubTree = 'y' and id = '" & cat.SubTree & "')"
-            For Each r As DataRow In SharedCode.DBConnection.GetDataTable(sql, SharedCode.MyMwPdmApi.DbwCustConnStr).Rows
+            sql = "SELECT DISTINCT(ID), NAME, SUBTREE FROM TblCategories where parent = (select id from TblCategories where isSubTree = 'y' and id = ?)"
+            For Each r As DataRow In SharedCode.DBConnection.GetDataTable(sql, SharedCode.MyMwPdmApi.DbwCustConnStr, cat.SubTree).Rows
                 NewCategory(children, r, cat)
             Next
         End If
