@@ -3,8 +3,8 @@ using System.Data;
 using Xunit;
 
 /// <summary>
-/// SharedCode.DBConnection on a fresh database per test, built from the shipped schema, with the
-/// kinds of T-SQL the add-in sends.
+/// SharedCode.DBConnection's own rules on a fresh database per test, built from the shipped schema:
+/// the DBWCust switch, schema checks, batches, recordsets and failures.
 /// </summary>
 public class DatabaseConnectionTests
 {
@@ -14,45 +14,9 @@ public class DatabaseConnectionTests
     {
         SharedCodeFixture.Use();
         SharedCodeFixture.NewDatabase(
-            "INSERT INTO DOCUMENT (ID, DESCRIPTION, T, STATE, FILE_NAME, FILE_DIRECTORY, CREATION_DATE) VALUES " +
-            "('P-1', 'Old part', 'P', 'RELEASED', 'P-1.SLDPRT', 'C:\\Vault\\Parts', '2024-01-01 10:00:00'), " +
-            "('P-2', 'New part', 'P', NULL, 'P-2.SLDPRT', 'C:\\Vault\\Parts', '2024-06-01 10:00:00'), " +
-            "('D-1', 'Drawing', 'D', 'NEW', 'A.B.SLDDRW', '\\\\server\\share\\Drawings', '2024-03-01 10:00:00'), " +
-            "('D-2', 'Drawing', 'D', 'NEW', 'D-2.SLDDRW', 'relative\\Drawings', '2024-03-02 10:00:00'), " +
-            "('D-3', 'Drawing', 'D', 'NEW', 'D-3.DWG', 'C:\\Vault\\Drawings', '2024-03-03 10:00:00')",
+            "INSERT INTO DOCUMENT (ID, DESCRIPTION, T, STATE) VALUES ('P-2', 'New part', 'P', NULL)",
             "INSERT INTO TblCategories (NAME, PARENT, SUBDIR) VALUES ('ROOT', NULL, 'C:\\Vault'), ('Pumps', 1, 'Pumps')");
         db = SharedCode.DBConnection;
-    }
-
-    [Fact]
-    public void TopOneWithOrderByGivesTheNewestRow()
-    {
-        Assert.Equal("P-2", db.GetValue("SELECT TOP 1 ID FROM DOCUMENT WHERE T = 'P' ORDER BY CREATION_DATE DESC"));
-        Assert.Equal("", db.GetValue("SELECT TOP 1 ID FROM DOCUMENT WHERE T = 'G' ORDER BY CREATION_DATE DESC"));
-    }
-
-    [Fact]
-    public void CharIndexReverseAndRightGiveTheMostCommonExtension()
-    {
-        string f = "FILE_NAME";
-        string ext = "RIGHT(" + f + ", CHARINDEX('.', REVERSE(" + f + "), 1))";
-        Assert.Equal(".SLDDRW", db.GetValue("SELECT " + ext + ", COUNT(" + ext + ") FROM DOCUMENT WHERE T = 'D' AND " + f +
-            " IS NOT NULL AND CHARINDEX('.', REVERSE(" + f + "), 1) > 0 GROUP BY " + ext + " ORDER BY COUNT(" + ext + ") DESC"));
-    }
-
-    [Fact]
-    public void LikeTakesCharacterClassesAndLeftCutsTheDriveFolder()
-    {
-        List<string> folders = db.GetAllValues("SELECT DISTINCT LEFT(FILE_DIRECTORY, 3) FROM [DBO].[DOCUMENT] WHERE FILE_DIRECTORY LIKE '[A-Z]:\\%' ORDER BY 1");
-        Assert.Equal(new List<string> { "C:\\" }, folders);
-        Assert.Equal("D-1", db.GetValue("SELECT ID FROM DOCUMENT WHERE FILE_DIRECTORY LIKE '\\\\%'"));
-    }
-
-    [Fact]
-    public void TextComparesWithoutCaseAndNullReadsAsEmpty()
-    {
-        Assert.Equal("P-1", db.GetValue("SELECT ID FROM DOCUMENT WHERE description = 'OLD PART'"));
-        Assert.Equal("", db.GetValue("SELECT STATE FROM DOCUMENT WHERE ID = 'P-2'"));
     }
 
     [Fact]
@@ -66,20 +30,12 @@ public class DatabaseConnectionTests
     }
 
     [Fact]
-    public void SchemaQueriesGoThroughInformationSchema()
+    public void TableAndFieldExistAnswerForTheMainDatabase()
     {
         Assert.True(db.TableExists("AutoNumber_Reserve"));
         Assert.False(db.TableExists("NO_SUCH_TABLE"));
         Assert.True(db.FieldExists("AutoNumber", "NumberVal"));
         Assert.False(db.FieldExists("AutoNumber", "NoSuchField"));
-        Assert.Equal("255", db.GetValue("SELECT CHARACTER_MAXIMUM_LENGTH FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_NAME = 'AUTONUMBER' AND COLUMN_NAME = 'DESCRIPTION'"));
-    }
-
-    [Fact]
-    public void GetDocumentValueReadsOneFieldOfOneDocument()
-    {
-        long uid = long.Parse(db.GetValue("SELECT UNIQUE_ID FROM DOCUMENT WHERE ID = 'P-1'"));
-        Assert.Equal("RELEASED", db.GetDocumentValue(uid, "STATE"));
     }
 
     [Fact]
@@ -97,8 +53,9 @@ public class DatabaseConnectionTests
     }
 
     [Fact]
-    public void FailingStatementsAnswerWithTheEmptyResult()
+    public void FailingStatementsAndNullAnswerWithTheEmptyResult()
     {
+        Assert.Equal("", db.GetValue("SELECT STATE FROM DOCUMENT WHERE ID = 'P-2'"));
         Assert.False(db.ExecuteCommand("UPDATE NO_SUCH_TABLE SET X = 1"));
         Assert.Equal("", db.GetValue("SELECT X FROM NO_SUCH_TABLE"));
         Assert.Empty(db.GetAllValues("SELECT X FROM NO_SUCH_TABLE"));

@@ -36,6 +36,6 @@ public class HostOptionsTests
     [Fact]
     public void TheUserFolderReplacesSpacesAndDotsInTheUserName()
     {
-        Assert.Equal(Path.Combine(SharedCodeFixture.Users, "Test_User"), SharedCode.MyMwPdmApi.MyUserFolder);
+        Assert.Equal(Path.Combine(SharedCodeFixture.Users, "Test_A_User"), SharedCode.MyMwPdmApi.MyUserFolder);
     }
 }

@@ -29,7 +29,7 @@ public static class SharedCodeFixture
             "[Host]", "GlobalParametersPath=" + Gpp, "Lang=EN", "CommandLog=" + CommandLog,
             "[Environment]", "DBWorksConnectionDSN=DBWorks", "DBWorksConnectionDBWCustDSN=DBWCust",
             "DBWorksConnectionUID=pdm", "DBWorksConnectionPWD=secret", "DBWorksApplicationName=DBWorks",
-            "[Options]", "USER_NAME=Test User", "USERS_DIR=" + Users, "LST_DIR=" + Lists, "PAR_DIR=" + Gpp,
+            "[Options]", "USER_NAME=Test.A User", "USERS_DIR=" + Users, "LST_DIR=" + Lists, "PAR_DIR=" + Gpp,
         });
         Environment.SetEnvironmentVariable("MWPDMAPI_SETTINGS", Path.Combine(Folder, "settings.ini"));
         Environment.SetEnvironmentVariable("ODBCINI", Path.Combine(Folder, "odbc.ini"));

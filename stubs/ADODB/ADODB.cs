@@ -175,8 +175,6 @@ namespace ADODB
             for (int i = 0; i < names.Length; i++) fields.Add(new Field(names[i], values, i));
         }
 
-        public int Count { get { return fields.Count; } }
-
         /// <summary>A field by position or by name.</summary>
         public Field this[object index]
         {
@@ -257,9 +255,8 @@ namespace ADODB
     /// <summary>
     /// Turns the T-SQL the add-in sends into SQLite statements: a batch is split into its
     /// statements (at ';', GO lines and a new INSERT, UPDATE, DELETE, CREATE, DROP or ALTER), and
-    /// TOP n, the dbo prefix, [brackets], N'' literals, INFORMATION_SCHEMA, CONVERT, COLLATE, LEFT,
-    /// RIGHT, ISNULL, GETDATE, IDENTITY and text column types are rewritten. Quoted literals are
-    /// left as they are.
+    /// TOP n, the dbo prefix, [brackets], INFORMATION_SCHEMA, CONVERT, COLLATE, LEFT, RIGHT,
+    /// IDENTITY and text column types are rewritten. Quoted literals are left as they are.
     /// </summary>
     internal static class TSql
     {
@@ -357,18 +354,14 @@ namespace ADODB
 
         private static string Rewrite(string sql)
         {
-            sql = Replace(sql, @"(?<![\w$])N(?=')", m => "");
             sql = Replace(sql, @"(\[dbo\]|\bdbo)\.", m => "");
             sql = Replace(sql, @"\[([^\]]*)\]", m => "\"" + m.Groups[1].Value + "\"");
             sql = Replace(sql, @"\bINFORMATION_SCHEMA\.(COLUMNS|TABLES)\b", m => "INFORMATION_SCHEMA_" + m.Groups[1].Value);
             sql = Replace(sql, @"\b(LEFT|RIGHT)\s*\(", m => "TSQL_" + m.Groups[1].Value + "(");
-            sql = Replace(sql, @"\bISNULL\s*\(", m => "IFNULL(");
-            sql = Replace(sql, @"\bGETDATE\s*\(\s*\)", m => "datetime('now', 'localtime')");
             sql = Replace(sql, @"\bCOLLATE\s+\w+", m => "COLLATE NOCASE");
             if (Regex.IsMatch(Mask(sql), @"^\s*(CREATE|ALTER)\s+TABLE\b", Options))
             {
                 sql = Replace(sql, @"\bINT(EGER)?\s+IDENTITY\s*(\(\s*\d+\s*,\s*\d+\s*\))?(\s+NOT\s+NULL)?\s+PRIMARY\s+KEY\b", m => "INTEGER PRIMARY KEY AUTOINCREMENT");
-                sql = Replace(sql, @"\(\s*MAX\s*\)", m => "");
                 sql = Replace(sql, @"\b(N?VARCHAR|N?CHAR|N?TEXT)\s*(\(\s*\d+\s*\))?", m => m.Value.TrimEnd() + " COLLATE NOCASE ");
             }
             for (Match m = Regex.Match(Mask(sql), @"\bCONVERT\s*\(", Options); m.Success; m = Regex.Match(Mask(sql), @"\bCONVERT\s*\(", Options))

@@ -26,19 +26,16 @@ namespace Outlook
         public string Body { get; set; } = "";
         public Attachments Attachments { get; } = new Attachments();
 
-        /// <summary>The file the message was written to by Display.</summary>
-        public string DisplayedFile { get; private set; } = "";
-
         public void Display()
         {
             string folder = Path.Combine(Path.GetTempPath(), "Outlook");
             Directory.CreateDirectory(folder);
-            DisplayedFile = Path.Combine(folder, "Mail_" + DateTime.Now.ToString("yyyyMMdd_HHmmss_fff") + ".txt");
+            string mail = Path.Combine(folder, "Mail_" + DateTime.Now.ToString("yyyyMMdd_HHmmss_fff") + ".txt");
             List<string> lines = new List<string> { "To: " + To, "Subject: " + Subject };
             foreach (string file in Attachments) lines.Add("Attachment: " + file);
             lines.Add("");
             lines.Add(Body);
-            File.WriteAllLines(DisplayedFile, lines);
+            File.WriteAllLines(mail, lines);
         }
     }
 

@@ -1,4 +1,4 @@
--- Demo vault: a user, a few documents, two binders and three numbering formats.
+-- Demo vault: a user, a few documents, two binders and four numbering formats.
 INSERT INTO DBWORKS_USERS (USER_ID, FULLNAME, GROUP_ID) VALUES ('demo', 'Demo User', 'DESIGN')
 GO
 INSERT INTO DOCUMENT (ID, DESCRIPTION, T, STATE, REVISION, FILE_NAME, FILE_DIRECTORY, CREATION_DATE) VALUES

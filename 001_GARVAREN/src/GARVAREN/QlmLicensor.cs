@@ -4,9 +4,10 @@ using GARVAREN.Soraco;
 namespace GARVAREN
 {
     /// <summary>
-    /// Base of an application's licence check through the QLM licence library. The answer is
-    /// asked for once and cached in LicenseRetrieved; ReleaseLicense gives the licence back, and
-    /// the next check asks the library again. ErrMsg holds the library's reason for a refusal.
+    /// Base of an application's licence check through the QLM licence library. The application's
+    /// GetTheLicense asks once and caches the answer in LicenseRetrieved; ReleaseLicense gives the
+    /// licence back, and the next check asks the library again. ErrMsg holds the library's reason
+    /// for a refusal.
     /// </summary>
     public abstract class QlmLicensor
     {
@@ -31,17 +32,8 @@ namespace GARVAREN
             }
         }
 
-        public virtual bool GetTheLicense()
-        {
-            PossiblyResetLicenseRetrieved();
-            if (LicenseRetrieved == null)
-            {
-                string errMsg = ErrMsg;
-                LicenseRetrieved = GarvarenQlmLicensing.GetTheLicense(LicFile, AppName, ProdDef, ref errMsg);
-                ErrMsg = errMsg;
-            }
-            return LicenseRetrieved == true;
-        }
+        /// <summary>Asks the licence library unless an answer is cached; the application supplies it.</summary>
+        public abstract bool GetTheLicense();
 
         /// <summary>Gives a retrieved licence back; a licence not retrieved is left alone.</summary>
         public void ReleaseLicense()
