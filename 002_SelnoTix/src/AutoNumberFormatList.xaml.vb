@@ -173,6 +173,9 @@ Class AutoNumberFormatList
         '-> UI Operations Only.
 
         Log.TraceStart(Me.GetType.FullName, Reflection.MethodBase.GetCurrentMethod.ToString)
+        ' A single click selects the item: the name's button would keep it from the tree. The
+        ' event passes the outer items first, so the clicked one ends selected.
+        If e.ClickCount = 1 Then CType(sender, TreeViewItem).IsSelected = True
         ' Only format items react to a double-click, and only when MySaveType is nonzero. Binder
         ' headers are ignored.
         If e.ClickCount = 2 AndAlso (vModel.MySaveType <> 0 And vModel.SelectedObject.GetType = GetType(AutoNumberFormat)) Then
@@ -189,6 +192,8 @@ Class AutoNumberFormatList
     ''' </summary>
     Private Sub ShowReserveNumberDialog()
         If Not IsNothing(vModel.SelectedFormat) Then
+            ' The list loads its formats by name only; the dialog needs the format's numbers.
+            If Not vModel.SelectedFormat.Loaded Then UtilityMethods.LoadFormat(vModel.SelectedFormat, False)
             Dim oVM As New ReserveNumbersVM(vModel.SelectedFormat)
             Dim oView As New ReserveNumbersView
             oView.DataContext = oVM

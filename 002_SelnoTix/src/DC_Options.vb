@@ -96,7 +96,7 @@ Friend Class DC_Options
 
     ''' <summary>
     ''' A format is loaded fully the first time it is selected, a binder so that its number
-    ''' settings are written when changed.
+    ''' settings are written when changed. The selection's kind shows its property panel.
     ''' </summary>
     Public Overrides Property SelectedObject As Object
         Get
@@ -113,6 +113,8 @@ Friend Class DC_Options
                 If Not CType(value, AutoNumberBinder).Loaded Then UtilityMethods.LoadBinder(value, False, True)
                 SelectedBinder = value
             End If
+            FormatIsSelected = TypeOf value Is AutoNumberFormat
+            BinderIsSelected = TypeOf value Is AutoNumberBinder
             MyBase.SelectedObject = value
         End Set
     End Property
@@ -196,6 +198,7 @@ Friend Class DC_Options
         copy.Id = 0
         copy.Name = name
         copy.BinderName = If(IsNothing(NewFormatBinder), "", NewFormatBinder.Name)
+        If Not IsNothing(NewFormatBinder) AndAlso NewFormatBinder.LinkFormatNumbers Then copy.NumberVal = NewFormatBinder.LinkedNumber
         If UtilityMethods.SaveFormat(copy) Then CopiedFormat = copy
     End Sub
 
@@ -255,11 +258,11 @@ Friend Class DC_Options
     End Sub
 
     ''' <summary>
-    ''' Unlinks the category; its linked children are unchecked, and so unlinked, one by one.
+    ''' Unlinks the category and every category under it, loaded or not.
     ''' </summary>
     Private Sub CategoryUnChecked(sender As Object, e As EventArgs)
         Dim linked As String = CType(sender, AutoNumberCategory).LinkedCategoryString
-        If Not IsNothing(SelectedFormat) AndAlso SelectedFormat.LinkedCategories.RemoveAll(Function(c) c.Equals(linked, StringComparison.OrdinalIgnoreCase)) > 0 Then
+        If Not IsNothing(SelectedFormat) AndAlso SelectedFormat.LinkedCategories.RemoveAll(Function(c) c.Equals(linked, StringComparison.OrdinalIgnoreCase) OrElse c.StartsWith(linked & ",", StringComparison.OrdinalIgnoreCase)) > 0 Then
             SelectedFormat.UnsavedChanges = True
         End If
     End Sub

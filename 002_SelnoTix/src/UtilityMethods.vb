@@ -367,8 +367,9 @@ Friend Class UtilityMethods
                         End If
 
                     Case "EcFormats".ToUpper
-                        ' Entries are added to whatever EcFormats already holds and are not
-                        ' trimmed, so "A, B" yields "A" and " B".
+                        ' The list is filled afresh; entries are not trimmed, so "A, B" yields
+                        ' "A" and " B".
+                        frm.EcFormats.Clear()
                         If fldVal <> "" Then
                             Dim tmpAry() As String = {}
                             Try

@@ -33,6 +33,7 @@ Public Class FormatOptionsTests
         Assert.Equal({"Mechanical", "It's new"}, model.TopLevelObjects.Cast(Of AutoNumberBinder).Select(Function(b) b.Name).ToArray)
         Assert.Equal({"NONE", "Mechanical", "It's new"}, model.AllBinders.Select(Function(b) b.Name).ToArray)
         Assert.Same(model.SelectedBinder, model.TopLevelObjects(1))
+        Assert.True(model.BinderIsSelected And Not model.FormatIsSelected)
         Assert.Equal("Pumps", model.TopCategories.Single.Name)
         Assert.Equal("Pumps,Valves", model.TopCategories.Single.MyChildren.Single.LinkedCategoryString)
     End Sub
