@@ -127,8 +127,10 @@ Friend Class DC_Options
 
 #Region "Background work"
     Friend Sub StartABackgroundProcess(pType As BackgroundProcessType)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, pType.ToString)
         CurrentBackgroundProcess = pType
         MyBackgroundProcessor.StartProcessing(pType.ToString, "Please wait", "", -1, "", -2, "")
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, pType.ToString)
     End Sub
 
     Public Sub BackgroundWorker_MainWork_BackgroundThread() Implements IBackgroundWorkerHelper.BackgroundWorker_MainWork_BackgroundThread
@@ -161,11 +163,13 @@ Friend Class DC_Options
     End Sub
 
     Private Sub LoadAllBinders()
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         Dim binders As New ObservableCollection(Of AutoNumberBinder) From {New AutoNumberBinder() With {.Name = "NONE"}}
         For Each obj As Object In TopLevelObjects
             If TypeOf obj Is AutoNumberBinder Then binders.Add(obj)
         Next
         AllBinders = binders
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 
     ''' <summary>
@@ -186,6 +190,7 @@ Friend Class DC_Options
     ''' </summary>
     Private Sub CopyFormat()
         If IsNothing(SelectedFormat) Then Return
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, SelectedFormat.Name)
         Dim copy As New AutoNumberFormat(SelectedFormat.Id)
         UtilityMethods.LoadFormat(copy, False)
         Dim name As String = SelectedFormat.Name & " - Copy"
@@ -200,18 +205,22 @@ Friend Class DC_Options
         copy.BinderName = If(IsNothing(NewFormatBinder), "", NewFormatBinder.Name)
         If Not IsNothing(NewFormatBinder) AndAlso NewFormatBinder.LinkFormatNumbers Then copy.NumberVal = NewFormatBinder.LinkedNumber
         If UtilityMethods.SaveFormat(copy) Then CopiedFormat = copy
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
     End Sub
 
     Private Sub SetExpanded(cats As ObservableCollection(Of AutoNumberCategory), expand As Boolean)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, expand.ToString)
         For Each cat As AutoNumberCategory In cats
             cat.IsExpanded = expand
             SetExpanded(cat.MyChildren, expand)
         Next
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, expand.ToString)
     End Sub
 #End Region
 
 #Region "Categories"
     Private Function NewCategory(col As ObservableCollection(Of AutoNumberCategory), r As DataRow, parent As AutoNumberCategory) As AutoNumberCategory
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, r(1).ToString)
         Dim cat As New AutoNumberCategory
         UtilityMethods.AddCategoryToCollection(col, r, cat)
         cat.MyParent = parent
@@ -219,6 +228,7 @@ Friend Class DC_Options
         AddHandler cat.ExpandedForTheFirstTime, AddressOf CategoryExpanded
         AddHandler cat.Checked, AddressOf CategoryChecked
         AddHandler cat.UnChecked, AddressOf CategoryUnChecked
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, cat.LinkedCategoryString)
         Return cat
     End Function
 
@@ -227,6 +237,7 @@ Friend Class DC_Options
     ''' links them.
     ''' </summary>
     Private Sub LoadChildCategories(cat As AutoNumberCategory)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, cat.LinkedCategoryString)
         Dim children As New ObservableCollection(Of AutoNumberCategory)
         Dim sql As String = "SELECT DISTINCT(ID), NAME, SUBTREE FROM TblCategories where parent = ? AND ID <> ? ORDER BY NAME"
         For Each r As DataRow In SharedCode.DBConnection.GetDataTable(sql, SharedCode.MyMwPdmApi.DbwCustConnStr, cat.Id, cat.Id).Rows
@@ -241,30 +252,37 @@ Friend Class DC_Options
         cat.MyChildren = children
         cat.ChildrenLoaded = True
         If Not IsNothing(SelectedFormat) Then UtilityMethods.LoadLinkedCategories(SelectedFormat, children)
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, cat.LinkedCategoryString)
     End Sub
 
     Private Sub CategoryExpanded(sender As Object, e As EventArgs)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         For Each child As AutoNumberCategory In CType(sender, AutoNumberCategory).MyChildren
             If Not child.ChildrenLoaded Then LoadChildCategories(child)
         Next
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 
     Private Sub CategoryChecked(sender As Object, e As EventArgs)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         Dim linked As String = CType(sender, AutoNumberCategory).LinkedCategoryString
         If Not IsNothing(SelectedFormat) AndAlso Not SelectedFormat.LinkedCategories.Contains(linked, StringComparer.OrdinalIgnoreCase) Then
             UtilityMethods.AddToLinkedCategories(SelectedFormat, linked)
             SelectedFormat.UnsavedChanges = True
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 
     ''' <summary>
     ''' Unlinks the category and every category under it, loaded or not.
     ''' </summary>
     Private Sub CategoryUnChecked(sender As Object, e As EventArgs)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         Dim linked As String = CType(sender, AutoNumberCategory).LinkedCategoryString
         If Not IsNothing(SelectedFormat) AndAlso SelectedFormat.LinkedCategories.RemoveAll(Function(c) c.Equals(linked, StringComparison.OrdinalIgnoreCase) OrElse c.StartsWith(linked & ",", StringComparison.OrdinalIgnoreCase)) > 0 Then
             SelectedFormat.UnsavedChanges = True
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 #End Region
 
@@ -282,21 +300,24 @@ Friend Class DC_Options
     End Function
 
     Private Function OkName(name As String, kind As String, query As String, ByRef message As String) As Boolean
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
+        Dim ok As Boolean = False
         If name.Trim = "" Then
             message = "Please enter a valid name for the " & kind
-            Return False
-        End If
-        If SharedCode.DBConnection.GetAllValues(query).Exists(Function(n) n.Equals(name, StringComparison.OrdinalIgnoreCase)) Then
+        ElseIf SharedCode.DBConnection.GetAllValues(query).Exists(Function(n) n.Equals(name, StringComparison.OrdinalIgnoreCase)) Then
             message = "The " & kind & " name " & name & " already exists - please try again"
-            Return False
+        Else
+            ok = True
         End If
-        Return True
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name & "|" & ok.ToString)
+        Return ok
     End Function
 
     ''' <summary>
     ''' A new format has the default settings; in a linking binder it starts at the binder's number.
     ''' </summary>
     Friend Sub CreateNewFormat(name As String, bind As AutoNumberBinder)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
         Dim frm As New AutoNumberFormat With {.Name = name}
         If Not IsNothing(bind) Then
             frm.BinderName = bind.Name
@@ -307,12 +328,14 @@ Friend Class DC_Options
             SelectedObject = frm
             frm.IsSelected = True
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
     End Sub
 
     ''' <summary>
     ''' Puts a saved format in its binder, or at the top level, and marks it loaded.
     ''' </summary>
     Private Sub AddToTree(frm As AutoNumberFormat, bind As AutoNumberBinder)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Name)
         frm.Loaded = True
         If IsNothing(bind) Then
             TopLevelObjects.Add(frm)
@@ -321,9 +344,11 @@ Friend Class DC_Options
             bind.Formats.Add(frm)
             bind.IsExpanded = True
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Name)
     End Sub
 
     Friend Sub CreateNewBinder(name As String)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
         If SharedCode.DBConnection.ExecuteCommand("INSERT INTO AutoNumberBinders (NAME, LinkFormatNumbers) VALUES (?, 0)", name) Then
             Dim bind As New AutoNumberBinder(CLng(SharedCode.DBConnection.GetValue("SELECT MAX(ID) FROM AutoNumberBinders"))) With {.Name = name}
             bind.Loaded = True
@@ -332,6 +357,7 @@ Friend Class DC_Options
             SelectedObject = bind
             bind.IsSelected = True
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
     End Sub
 
     ''' <summary>
@@ -339,17 +365,21 @@ Friend Class DC_Options
     ''' </summary>
     Friend Sub DeleteFormat(frm As AutoNumberFormat)
         If IsNothing(frm) Then Return
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Id.ToString)
         If SharedCode.DBConnection.ExecuteCommand("DELETE FROM AUTONUMBER WHERE ID = ?; DELETE FROM AutoNumberLinkedCategories WHERE FormatID = ?; DELETE FROM AUTONUMBER_CANCEL WHERE FORMAT_ID = ?", frm.Id, frm.Id, frm.Id) Then
             RemoveFromTree(frm)
             If frm Is SelectedFormat Then SelectedFormat = Nothing
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Id.ToString)
     End Sub
 
     Private Sub RemoveFromTree(frm As AutoNumberFormat)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Name)
         TopLevelObjects.Remove(frm)
         For Each bind As AutoNumberBinder In AllBinders
             bind.Formats.Remove(frm)
         Next
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Name)
     End Sub
 
     ''' <summary>
@@ -357,6 +387,7 @@ Friend Class DC_Options
     ''' </summary>
     Friend Sub DeleteBinder(bind As AutoNumberBinder)
         If IsNothing(bind) Then Return
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, bind.Name)
         If SharedCode.DBConnection.ExecuteCommand("DELETE FROM AutoNumberBinders WHERE ID = ?; UPDATE AUTONUMBER SET BINDER = NULL WHERE BINDER = ?", bind.ID, bind.Name) Then
             TopLevelObjects.Remove(bind)
             AllBinders.Remove(bind)
@@ -368,26 +399,31 @@ Friend Class DC_Options
             bind.Formats.Clear()
             If bind Is SelectedBinder Then SelectedBinder = Nothing
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, bind.Name)
     End Sub
 
     Friend Sub RenameFormat(frm As AutoNumberFormat, name As String)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
         If SharedCode.DBConnection.ExecuteCommand("UPDATE AUTONUMBER SET DESCRIPTION = ? WHERE ID = ?", name, frm.Id) Then
             Dim unsaved As Boolean = frm.UnsavedChanges
             frm.Name = name
             frm.UnsavedChanges = unsaved
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
     End Sub
 
     ''' <summary>
     ''' Formats refer to their binder by name, so they follow the rename.
     ''' </summary>
     Friend Sub RenameBinder(bind As AutoNumberBinder, name As String)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
         If SharedCode.DBConnection.ExecuteCommand("UPDATE AutoNumberBinders SET NAME = ? WHERE ID = ?; UPDATE AUTONUMBER SET BINDER = ? WHERE BINDER = ?", name, bind.ID, name, bind.Name) Then
             bind.Name = name
             For Each frm As AutoNumberFormat In bind.Formats
                 frm.BinderName = name
             Next
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, name)
     End Sub
 
     ''' <summary>
@@ -398,6 +434,7 @@ Friend Class DC_Options
         If IsNothing(frm) Then Return
         Dim newName As String = If(IsNothing(bind), "", bind.Name)
         If newName.Equals(frm.BinderName, StringComparison.OrdinalIgnoreCase) Then Return
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Name & "|" & newName)
         If SharedCode.DBConnection.ExecuteCommand("UPDATE AUTONUMBER SET BINDER = ? WHERE ID = ?", If(IsNothing(bind), Nothing, bind.Name), frm.Id) Then
             RemoveFromTree(frm)
             frm.BinderName = newName
@@ -411,33 +448,42 @@ Friend Class DC_Options
                 End If
             End If
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, frm.Name & "|" & newName)
     End Sub
 #End Region
 
 #Region "Format filters"
     Friend Sub AddFormatFilter()
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         GlobalOptions.FormatFilters.Add(New FormatFilter())
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 
     Friend Sub RemoveFormatFilter(filter As FormatFilter)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         Dim i As Integer = FilterIndex(filter)
         If i > 0 Then GlobalOptions.FormatFilters.Remove(i)
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 
     Friend Sub MoveUp(filter As FormatFilter)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         Dim i As Integer = FilterIndex(filter)
         If i > 1 Then
             GlobalOptions.FormatFilters.Remove(i)
             GlobalOptions.FormatFilters.Add(filter, Before:=i - 1)
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 
     Friend Sub MoveDown(filter As FormatFilter)
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         Dim i As Integer = FilterIndex(filter)
         If i > 0 And i < GlobalOptions.FormatFilters.Count Then
             GlobalOptions.FormatFilters.Remove(i)
             GlobalOptions.FormatFilters.Add(filter, After:=i)
         End If
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
     End Sub
 
     ''' <summary>
@@ -458,12 +504,16 @@ Friend Class DC_Options
     ''' on closing. Without duplicates the table is dropped at once.
     ''' </summary>
     Friend Function ShouldShowFormatsWithSameFormatList() As Boolean
+        SharedCode.Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, "")
         Dim table As String = "TMP_" & Replace(Replace(Replace(Replace(SharedCode.MyMwPdmApi.GetOption("USER_NAME"), " ", "_"), ".", "_"), "'", "_"), "]", "_") & "_FORMAT_CHECK"
         If SharedCode.DBConnection.TableExists(table) Then Application.DropTable(table)
         Dim binderLength As Integer = Math.Max(Math.Max(Application.GetFieldLength("AUTONUMBER", "BINDER"), Application.GetFieldLength("AUTONUMBERBINDERS", "NAME")), 1)
         Dim sql As String = "CREATE TABLE [DBO].[" & table & "] (ID INT, DESCRIPTION VARCHAR(" & Math.Max(Application.GetFieldLength("AUTONUMBER", "DESCRIPTION"), 1) &
             "), NUMBERFORMAT VARCHAR(" & Math.Max(Application.GetFieldLength("AUTONUMBER", "NUMBERFORMAT"), 1) & "), BINDER VARCHAR(" & binderLength & "), BINDER_IS_LINKED INT)"
-        If SharedCode.DBConnection.TableExists(table) OrElse Not SharedCode.DBConnection.ExecuteCommand(sql) Then Return False
+        If SharedCode.DBConnection.TableExists(table) OrElse Not SharedCode.DBConnection.ExecuteCommand(sql) Then
+            SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, table & "|False")
+            Return False
+        End If
 
         sql = "INSERT INTO [DBO].[" & table & "] (ID, DESCRIPTION, NUMBERFORMAT, BINDER, BINDER_IS_LINKED) " &
             "SELECT ID, DESCRIPTION, NUMBERFORMAT, BINDER, CASE WHEN BINDER IN (SELECT NAME FROM AUTONUMBERBINDERS WHERE LINKFORMATNUMBERS = 1) THEN 1 ELSE 0 END " &
@@ -473,10 +523,12 @@ Friend Class DC_Options
         Dim count As String = If(SharedCode.DBConnection.ExecuteCommand(sql), SharedCode.DBConnection.GetValue("SELECT COUNT(*)" & where), "")
         If count = "" Or count = "0" Then
             Application.DropTable(table)
+            SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, table & "|False")
             Return False
         End If
         DupFormatsQuery = "SELECT *" & where & " ORDER BY NUMBERFORMAT, DESCRIPTION, BINDER"
         DupFormatsTable = table
+        SharedCode.Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodInfo.GetCurrentMethod.ToString, table & "|True")
         Return True
     End Function
 End Class

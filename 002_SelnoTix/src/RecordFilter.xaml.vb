@@ -9,10 +9,12 @@ Friend Class RecordFilter
     ''' </summary>
     Public Sub New(ByVal tbl As String, ByVal parent As AdvancedFilter, Optional ByVal defaultFld As String = "")
         InitializeComponent()
+        Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, tbl & "|" & defaultFld)
         For Each col As DataColumn In SharedCode.DBConnection.GetDataTable("SELECT * FROM " & tbl & " WHERE 1 = 0").Columns
             comboField.Items.Add(col.ColumnName)
             If col.ColumnName.Equals(defaultFld, StringComparison.OrdinalIgnoreCase) Then comboField.SelectedItem = col.ColumnName
         Next
+        Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, tbl & "|" & defaultFld)
     End Sub
 
     ''' <summary>
@@ -21,8 +23,10 @@ Friend Class RecordFilter
     ''' </summary>
     Friend Function GetMyFilter() As String
         If IsNothing(comboField.SelectedItem) Then Return ""
+        Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, "")
         Dim condition As String = comboField.SelectedItem.ToString & " " & CType(comboOperator.SelectedItem, ComboBoxItem).Content.ToString & " '" & txtValue.Text.Replace("'", "''") & "'"
         If comboAndOr.Visibility = Visibility.Visible Then condition = CType(comboAndOr.SelectedItem, ComboBoxItem).Content.ToString & " " & condition
+        Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, condition)
         Return condition
     End Function
 End Class

@@ -1542,9 +1542,12 @@ Friend Class UtilityMethods
     ''' description, revision, file name and folder.
     ''' </summary>
     Friend Shared Function GetOtherCadDrawings(ext As String) As DataTable
+        Log.TraceStart("UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString, ext)
         Dim sql As String = String.Format("SELECT {0}, {1}, {2}, {3}, {4}, {5} FROM {6} WHERE {7} = 'D' AND {4} LIKE ? ORDER BY {1}",
             Localizer.UidField, Localizer.IdField, Localizer.Description, Localizer.RevField, Localizer.FileNameField, Localizer.FileDirectoryField, Localizer.DocTable, Localizer.TField)
-        Return DBConnection.GetDataTable(sql, MyMwPdmApi.ConnStr, "%" & ext)
+        Dim drawings As DataTable = DBConnection.GetDataTable(sql, MyMwPdmApi.ConnStr, "%" & ext)
+        Log.TraceEnd("UtilityMethods", System.Reflection.MethodBase.GetCurrentMethod.ToString, ext & "|" & drawings.Rows.Count.ToString)
+        Return drawings
     End Function
     ''' <summary>
     ''' Reads state, revision, file name and checked-out user in four separate lookups. The state
