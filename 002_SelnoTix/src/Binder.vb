@@ -228,6 +228,7 @@ Public Class Binder
                 If intId > 0 Then
                     Dim cFormat As New Format(intId)
                     cFormat.MyBinder = Me
+                    cFormat.BinderName = Me.Name
                     MyFormats.Add(cFormat, cFormat.Id)
                 End If
             Next

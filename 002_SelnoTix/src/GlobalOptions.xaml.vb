@@ -327,7 +327,7 @@ Public Class GlobalOptions
         ' idx equal to Count means the filter is already last.
         If idx = 0 OrElse idx = MyGlobalOpts.FormatFilters.Count Then Exit Sub 'This filter is either not in the list or is already the bottom of the list
         MyGlobalOpts.FormatFilters.Remove(idx)
-        MyGlobalOpts.FormatFilters.Add(ff, Nothing, idx + 1)
+        MyGlobalOpts.FormatFilters.Add(ff, Nothing, Nothing, idx)
         dgFormatFilters.Items.Refresh()
         'This will move the selection back to the first of the list
     End Sub

@@ -579,7 +579,7 @@ Partial Public Class Options
             newFormat.UseParentCategory = form.UseParentCategory
             newFormat.IsEcFormat = form.IsEcFormat
             newFormat.HiddenInUi = form.HiddenInUi
-            newFormat.EcFormats = form.EcFormats
+            newFormat.EcFormats = New List(Of String)(form.EcFormats)
             newFormat.UpdateConfigBomNumber = form.UpdateConfigBomNumber
             newFormat.DontCategorizeAlignedConfiguration = form.DontCategorizeAlignedConfiguration
             newFormat.Lock = form.Lock
@@ -591,7 +591,7 @@ Partial Public Class Options
             newFormat.RevToOutput = form.RevToOutput
             newFormat.RecategorizeOnRename = form.RecategorizeOnRename
             newFormat.UpdateDescriptionOnRenameRecategorize = form.UpdateDescriptionOnRenameRecategorize
-            newFormat.LinkedCategories = form.LinkedCategories
+            newFormat.LinkedCategories = New List(Of String)(form.LinkedCategories)
             ' An Id still -1 after saving means the format was not stored, and it is then added to
             ' no collection or tree.
             newFormat.SaveProperties()

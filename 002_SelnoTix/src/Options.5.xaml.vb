@@ -651,6 +651,9 @@ exitsub:
             sql = "UPDATE AUTONUMBER SET BINDER = '" & Replace(newname, "'", "''") + "' WHERE BINDER = '" & Replace(oldname, "'", "''") + "'"
             SharedCode.DBConnection.ExecuteCommand(sql)
             bind.Name = newname
+            For Each thisFormat As Format In bind.MyFormats
+                thisFormat.BinderName = newname
+            Next
             If Not IsNothing(bind.MyLabel) Then bind.MyLabel.txtname.Text = newname
 
             ' Pick lists are matched to the old name without regard to case. Only the first match
