@@ -111,7 +111,7 @@ Partial Public Class Options
         ' While this grid is up, Esc cancels the close and Enter closes without saving. Hiding the
         ' grid clears both, so they stop catching those keys.
         Me.btnCancelCloseDupFormats.IsCancel = True
-        Me.btnCloseNoSave.IsDefault = True
+        Me.btnCloseNoSaveDupFormats.IsDefault = True
     End Sub
 
     Private Sub HideDupFormatsGrid()
@@ -119,7 +119,7 @@ Partial Public Class Options
         Me.gridDupFormats.Visibility = Visibility.Collapsed
         Me.gridDupFormats.IsEnabled = False
         Me.btnCancelCloseDupFormats.IsCancel = False
-        Me.btnCloseNoSave.IsDefault = False
+        Me.btnCloseNoSaveDupFormats.IsDefault = False
     End Sub
 
     ''' <summary>
