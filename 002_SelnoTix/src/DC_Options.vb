@@ -186,7 +186,8 @@ Friend Class DC_Options
     End Sub
 
     ''' <summary>
-    ''' A copy is the format as saved, named "name - Copy" (then "- Copy2"...) in NewFormatBinder.
+    ''' A copy is the format as saved, named "name - Copy" (then "- Copy2"...) in NewFormatBinder;
+    ''' in a linking binder it starts at the binder's number.
     ''' </summary>
     Private Sub CopyFormat()
         If IsNothing(SelectedFormat) Then Return
