@@ -2876,11 +2876,11 @@ Public Class Format
                     HiddenInUi = False
                 End If
             Case "EcFormats".ToUpper()
+                EcFormats.Clear()
                 If Val <> "" Then
                     Try
-                        ' Entries are appended to the current list, without trimming and without
-                        ' clearing it first. Each known code also ticks its box, matched
-                        ' case-insensitively.
+                        ' The list is filled afresh, without trimming. Each known code also ticks
+                        ' its box, matched case-insensitively.
                         For Each ec As String In Split(Val, ",")
                             EcFormats.Add(ec)
                             If Not IsNothing(MyProperties) Then

@@ -179,6 +179,9 @@ Public Class FormatProperties
         Log.Write("Updating Save AS Radios...")
         UpdateSaveAsRadios()
 
+        Log.Write("Updating EC Boxes...")
+        UpdateEcUi()
+
 
         Log.Write("Updating Folder Format...")
         ' The rebuild clears the items and reassigns the combo text. The flag is off only for that

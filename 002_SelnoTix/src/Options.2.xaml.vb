@@ -248,6 +248,8 @@ Partial Public Class Options
     Private Sub LoadCategories(thisFormat As Format)
 
         thisFormat.MyProperties.CatTree = CategoryTree
+        'below the instructions and their buttons, which take row 0
+        Grid.SetRow(CategoryTree, 1)
         thisFormat.MyProperties.gridCategories.Children.Add(CategoryTree)
 
 

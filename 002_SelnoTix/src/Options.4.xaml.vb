@@ -449,6 +449,10 @@ Partial Public Class Options
 
     Private Sub MenuCopyFormatSelected(sender As Object, e As RoutedEventArgs)
         If Not IsNothing(ClickedOnFormat) Then
+            'a right-clicked format need not have been selected, so load it before copying
+            If Not ClickedOnFormat.ILoaded Then
+                ClickedOnFormat.SetProperties()
+            End If
             If ClickedOnFormat.BinderName = "" Then
                 StartCopyFormat(ClickedOnFormat)
             Else

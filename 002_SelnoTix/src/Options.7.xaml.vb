@@ -314,6 +314,8 @@ Partial Public Class Options
             LoadCatChildren(TopCat, False, True, True)
         Next
         SkipTreeItemExpandingEvent = False
+        'the deeper items were built with TreeItemExpanded skipped, so tick their links here
+        LoadLinkedCategories(SelectedFormat)
         HideLoadCatsGrid()
         ShowMainGrid()
     End Sub
