@@ -333,12 +333,13 @@ public class BackgroundProcessing : INotifyPropertyChanged
 
     /// <summary>
     /// Runs on the starting thread after DoWork ends, whether the work finished normally or threw.
-    /// The result and error in e are not passed on to subscribers.
+    /// e is passed on to subscribers, who can cast it to RunWorkerCompletedEventArgs to read the
+    /// result and error.
     /// </summary>
     void BWorker_RunWorkerCompleted(object sender, RunWorkerCompletedEventArgs e)
     {
         Log.TraceStart(this.GetType().FullName, MethodBase.GetCurrentMethod().ToString());
-        OnBackgroundWorkerPostEventUiThread(EventArgs.Empty);  
+        OnBackgroundWorkerPostEventUiThread(e);  
         Log.TraceEnd(this.GetType().FullName, MethodBase.GetCurrentMethod().ToString());
     }
 

@@ -243,8 +243,9 @@ Friend Class BackgroundProcessing
     Private Sub BWorker_RunWorkerCompleted(ByVal sender As Object, _
             ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
 
-        ' Runs on the thread that started the worker, so subscribers may touch the UI.
-        OnBackgroundWorkerPostEventUiThread(EventArgs.Empty)
+        ' Runs on the thread that started the worker, so subscribers may touch the UI. e is passed
+        ' on, so a subscriber can read the result and error.
+        OnBackgroundWorkerPostEventUiThread(e)
 
     End Sub
 
