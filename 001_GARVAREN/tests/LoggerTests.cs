@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using GARVAREN.Common;
 using Xunit;
@@ -45,14 +46,19 @@ public class LoggerTests
         string recent = Path.Combine(asmFolder, DateTime.Now.AddDays(-2).ToString("yyyyMMdd"), "120000");
         Directory.CreateDirectory(old);
         Directory.CreateDirectory(recent);
+        string thirteenthOfJanuary = Path.Combine(asmFolder, "20200113");
+        Directory.CreateDirectory(thirteenthOfJanuary);
         File.WriteAllText(Path.Combine(old, "x.LOG"), "");
 
         GARVAREN_Logger_NLOG logger = new GARVAREN_Logger_NLOG(name);
         logger.SetLogDays(7);
-        logger.RemoveOldLogs();
+        CultureInfo culture = CultureInfo.CurrentCulture;
+        CultureInfo.CurrentCulture = new CultureInfo("en-GB");
+        try { logger.RemoveOldLogs(); } finally { CultureInfo.CurrentCulture = culture; }
 
         Assert.False(Directory.Exists(Path.GetDirectoryName(old)));
         Assert.True(Directory.Exists(recent));
+        Assert.False(Directory.Exists(thirteenthOfJanuary));
         Directory.Delete(asmFolder, true);
     }
 }

@@ -221,7 +221,7 @@ Public MustInherit Class Logger_Base
                     Dim dateInt As Integer = 0
                     ' Only an all-digit 8-character date part, the yyyyMMdd stamp from
                     ' GetDateTimeString, is reordered to month/day/year before parsing. Other
-                    ' forms are passed to Date.TryParse as they are.
+                    ' forms are passed to Date.TryParse as they are. Both are read with the invariant culture.
                     If fname2.Length = 8 And Integer.TryParse(fname2, dateInt) Then
                         ' newer format
                         Dim yy = fname2.Substring(0, 4)
@@ -231,7 +231,7 @@ Public MustInherit Class Logger_Base
                     End If
                     Dim logDate As Date
                     ' Files whose date part doesn't parse are never deleted.
-                    If Date.TryParse(fname2, logDate) Then
+                    If Date.TryParse(fname2, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, logDate) Then
                         ' With LogDays = 7, a log stamped eight days ago is deleted and one
                         ' stamped six days ago is kept.
                         If logDate.AddDays(LogDays) < Date.Now Then deleteList.Add(IO.Path.Combine(FileDir, fName))

@@ -1247,17 +1247,15 @@ namespace GARVAREN.Common
                                 string tempMonth = temp.Substring(4, 2);
                                 string tempDay = temp.Substring(6);
 
-                                // The rebuilt text is month/day/year, and DateTime.TryParse reads
-                                // it with the current culture. Where the culture puts the day
-                                // first, a name like 20240305 can parse as the 3rd of May or not
-                                // at all.
+                                // The rebuilt text is month/day/year, which DateTime.TryParse
+                                // reads with the invariant culture.
                                 temp = tempMonth + "/" + tempDay + "/" + tempYear;
                             }
 
                             DateTime dtTemp;
                             try
                             {
-                                if (DateTime.TryParse(temp, out dtTemp))
+                                if (DateTime.TryParse(temp, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dtTemp))
                                 {
                                     // A file counts as expired once its date plus LogDays is
                                     // before now; the parsed date is midnight, so with 7 days a
@@ -1325,13 +1323,13 @@ namespace GARVAREN.Common
                     // folder is kept.
                     string tempDay = temp.Substring(6);
 
-                    // This uses the same month/day/year rebuild and the same culture-dependent
-                    // TryParse as the legacy path. The first 8 characters of a folder name are
+                    // This uses the same month/day/year rebuild as the legacy path, parsed with
+                    // the invariant culture. The first 8 characters of a folder name are
                     // taken as YYYYMMDD, the format GetDate produces.
                     temp = tempMonth + "/" + tempDay + "/" + tempYear;
 
                     DateTime dtTemp;
-                    if (DateTime.TryParse(temp, out dtTemp))
+                    if (DateTime.TryParse(temp, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out dtTemp))
                     {
                         if (dtTemp.AddDays(LogDays) < DateTime.Now)
                         {
@@ -1495,13 +1493,12 @@ namespace GARVAREN.Common
             List<string> returnValue = new List<string>();
 
             // The first 8 characters of the date-time string are taken as the yyyyMMdd folder
-            // name, so only today's runs are collected. A missing date folder makes GetDirectories
-            // throw.
+            // name, so only today's runs are collected. A missing date folder gives no files.
             string tempDate = SharedCode.General_Library.GetDateAndTimeString().Substring(0, 8);
 
             DirectoryInfo dir = new DirectoryInfo(Path.Combine(Path.GetTempPath(), "DaldeRio_PDM", applicationName, tempDate));
             
-            foreach (DirectoryInfo subDir in dir.GetDirectories())
+            foreach (DirectoryInfo subDir in dir.Exists ? dir.GetDirectories() : new DirectoryInfo[0])
             {
                 foreach (FileInfo file in subDir.GetFiles())
                 {
