@@ -1272,7 +1272,7 @@ public class Localization
 
     #region Localize DaldeRio DB Export Aliases
 
-    private Dictionary<string, string> DaldeRioAliases = new Dictionary<string, string>();
+    private Dictionary<string, string> DaldeRioAliases = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
     private string _aliasFolder;
     private string _aliasFullFile;
     private const string AliasFile = "DBWUI.MSG";
@@ -1477,9 +1477,9 @@ public class Localization
         {
             try
             {
-                using (StreamReader sr = new StreamReader(AliasFullFile, Encoding.ASCII))
+                using (StreamReader sr = new StreamReader(AliasFullFile, Encoding.Default))
                 {
-                    // Reads line by line as ASCII; a line counts only if, after tabs become spaces
+                    // Reads line by line in the system default code page; a line counts only if, after tabs become spaces
                     // and the ends are trimmed, it has text on both sides of its first space.
                     // Example: "UI_SCRIPT_Export_ALL\t\"Export All\"" gives key
                     // UI_SCRIPT_Export_ALL and value Export All.
