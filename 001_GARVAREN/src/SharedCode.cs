@@ -268,7 +268,8 @@ public class SharedCode
     private static Assembly MyResolveEventHandler(object sender, ResolveEventArgs args)
     {
         // Get passed assembly name - no version, public key, or culture
-        string asmName = args.Name.Substring(0, args.Name.IndexOf(","));
+        int commaIdx = args.Name.IndexOf(",");
+        string asmName = commaIdx >= 0 ? args.Name.Substring(0, commaIdx) : args.Name;
         
         bool doTrace = true;
         // NLog is matched case-insensitively.

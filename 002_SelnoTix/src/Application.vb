@@ -1602,11 +1602,11 @@ Public Class Application
     End Property
 
     ''' <summary>
-    ''' Uses the short name, the text before the first comma of the requested display name, so the
-    ''' name must contain a comma. Returning Nothing leaves the assembly unresolved.
+    ''' Uses the short name, the text before the first comma of the requested display name, or the
+    ''' whole name when it has none. Returning Nothing leaves the assembly unresolved.
     ''' </summary>
     Private Shared Function MyResolveEventHandler(sender As Object, args As ResolveEventArgs) As System.Reflection.Assembly
-        Dim shortName As String = args.Name.Substring(0, args.Name.IndexOf(","))
+        Dim shortName As String = args.Name.Split(","c)(0)
         Dim doLogging As Boolean = True
         ' No logging for these two names, so the handler does not call into logging while those
         ' assemblies are themselves being resolved.

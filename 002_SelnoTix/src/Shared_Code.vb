@@ -33,8 +33,8 @@ Public Class Shared_Code
     ''' <remarks></remarks>
     Private Shared Function MyResolveEventHandler(sender As Object, args As System.ResolveEventArgs) As Reflection.Assembly
         ' args.Name is the full display name, such as "NLog, Version=..., Culture=...". The part
-        ' before the first comma is the plain assembly name.
-        Dim requestingDLL As String = (args.Name.Substring(0, args.Name.IndexOf(",")))
+        ' before the first comma, or the whole name when it has none, is the plain assembly name.
+        Dim requestingDLL As String = args.Name.Split(","c)(0)
 
         Dim LogThis As Boolean = True
         ' NLog is resolved without logging, because writing a log entry while NLog itself is still
