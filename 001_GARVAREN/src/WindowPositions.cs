@@ -5,6 +5,7 @@ using System.Text;
 using System.Windows;
 using System.IO;
 using System.Reflection;
+using System.Globalization;
 
 /// <summary>
 /// Keeps one WindowPositions per application, keyed by upper-cased name, plus a current one. Every
@@ -119,8 +120,8 @@ public class WindowsManager : IWindowsManager
                                             string val1 = splt2[0];
                                             string val2 = splt2[1];
 
-                                            bool isDouble1 = double.TryParse(val1, out pctTop);
-                                            bool isDouble2 = double.TryParse(val2, out pctLeft);
+                                            bool isDouble1 = double.TryParse(val1, NumberStyles.Float, CultureInfo.InvariantCulture, out pctTop);
+                                            bool isDouble2 = double.TryParse(val2, NumberStyles.Float, CultureInfo.InvariantCulture, out pctLeft);
 
                                             if (isDouble1)
                                             {
@@ -325,7 +326,7 @@ public class WindowsManager : IWindowsManager
             }
             else
             {
-                line2 = string.Format("{0}|Position|{1},{2}", winName, pctTop, pctLeft);
+                line2 = string.Format(CultureInfo.InvariantCulture, "{0}|Position|{1},{2}", winName, pctTop, pctLeft);
                 if (build.ToString() == "")
                 {
                     build.Append(line2);
