@@ -158,7 +158,7 @@ Public MustInherit Class Logger_Base
     End Sub
     Friend Sub SetLogDays(days As Integer) Implements ILogger.SetLogDays
         ' Values outside 1 to 30 are ignored, not clamped, and the previous value stays.
-        If days <= maxLogDays And days >= 1 Then
+        If days <= maxLogDays And days >= minLogDays Then
             _logDays = days
         End If
     End Sub
