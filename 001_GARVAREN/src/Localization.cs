@@ -1479,8 +1479,9 @@ public class Localization
             {
                 using (StreamReader sr = new StreamReader(AliasFullFile, Encoding.Default))
                 {
-                    // Reads line by line in the system default code page; a line counts only if, after tabs become spaces
-                    // and the ends are trimmed, it has text on both sides of its first space.
+                    // Reads line by line in the system default code page; a line counts only if,
+                    // after tabs become spaces and the ends are trimmed, it has text on both sides
+                    // of its first space.
                     // Example: "UI_SCRIPT_Export_ALL\t\"Export All\"" gives key
                     // UI_SCRIPT_Export_ALL and value Export All.
                     while (sr.EndOfStream == false)
