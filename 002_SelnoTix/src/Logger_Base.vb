@@ -221,7 +221,8 @@ Public MustInherit Class Logger_Base
                     Dim dateInt As Integer = 0
                     ' Only an all-digit 8-character date part, the yyyyMMdd stamp from
                     ' GetDateTimeString, is reordered to month/day/year before parsing. Other
-                    ' forms are passed to Date.TryParse as they are. Both are read with the invariant culture.
+                    ' forms are passed to Date.TryParse as they are. Both are read with the
+                    ' invariant culture.
                     If fname2.Length = 8 And Integer.TryParse(fname2, dateInt) Then
                         ' newer format
                         Dim yy = fname2.Substring(0, 4)
