@@ -65,7 +65,7 @@ Friend Class AssemblyResolverHelper
             End If
         Next
         If useLogging Then
-            SharedCode.Log.TraceStart([GetType].FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, asmName.ToString & "|" & result.ToString)
+            SharedCode.Log.TraceEnd([GetType].FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, asmName.ToString & "|" & result.ToString)
         End If
         Return result
     End Function
