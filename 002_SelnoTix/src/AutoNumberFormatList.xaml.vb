@@ -258,6 +258,9 @@ Class AutoNumberFormatList
         oView.btnOk.IsDefault = False
         oView.btnCancel.IsCancel = False
 
+        ' remove the closed view so the next dialog is the only child
+        gridContent.Children.Remove(oView)
+
     End Sub
 
     Private Sub ShowMainGrid()
