@@ -15,10 +15,12 @@ Public Class AutoNumberFormatProperties
         Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, "")
         Dim MyDataContext As DC_Options = Me.DataContext
         Dim ReturnedPath As String
-        ReturnedPath = MyMwPdmApi.SelectAFolder(MyDataContext.SelectedFormat.BasePath, "Select the base path")
-        ' An empty result keeps the current BasePath.
-        If Not ReturnedPath = "" Then
-            MyDataContext.SelectedFormat.BasePath = ReturnedPath
+        If Not IsNothing(MyDataContext.SelectedFormat) Then
+            ReturnedPath = MyMwPdmApi.SelectAFolder(MyDataContext.SelectedFormat.BasePath, "Select the base path")
+            ' An empty result keeps the current BasePath.
+            If Not ReturnedPath = "" Then
+                MyDataContext.SelectedFormat.BasePath = ReturnedPath
+            End If
         End If
         Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, "")
     End Sub
