@@ -5,11 +5,12 @@ Partial Friend Class AutoNumberGlobalOptions
     Public Event RemoveSelectedFormat As System.Windows.RoutedEventHandler
 
     Private Sub OnRemoveSelectedFormat(ByVal e As System.Windows.RoutedEventArgs)
-        ' Exceptions from host handlers are swallowed, so a grid button click never fails.
+        ' Exceptions from host handlers are caught and reported, so a grid button click never fails.
         Try
             RaiseEvent RemoveSelectedFormat(Me, e)
         Catch ex As Exception
-
+            Log.WriteError(ex, "Unable to run the grid button's handler", Me.GetType().FullName, Reflection.MethodBase.GetCurrentMethod.ToString)
+            System.Windows.MessageBox.Show(ex.Message)
         End Try
 
     End Sub
@@ -19,7 +20,8 @@ Partial Friend Class AutoNumberGlobalOptions
         Try
             RaiseEvent ShowAdvancedFilter(Me, e)
         Catch ex As Exception
-
+            Log.WriteError(ex, "Unable to run the grid button's handler", Me.GetType().FullName, Reflection.MethodBase.GetCurrentMethod.ToString)
+            System.Windows.MessageBox.Show(ex.Message)
         End Try
     End Sub
 
