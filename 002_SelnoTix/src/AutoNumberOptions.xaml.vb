@@ -120,7 +120,7 @@ Partial Class AutoNumberOptions
             goodToClose = False
             FadeMainGrid()
             ShowCancelCloseGrid()
-        ElseIf CloseDupOk = False And vModel.ShouldShowFormatsWithSameFormatList() Then
+        ElseIf goodToClose And CloseDupOk = False And vModel.ShouldShowFormatsWithSameFormatList() Then
             ' Next lets check for duplicate formats and warn the user that they have some formats that are identical.
             goodToClose = False
             FadeMainGrid()
