@@ -897,7 +897,7 @@ Friend Class DaldeRioPdmApi
         Try
             FileCopySuccessful = MwPdmApp.File.FileCopy(fromFile, toFile, okOverwrite, AcLocked)
         Catch ex As Exception
-            Return False
+            FileCopySuccessful = False
         End Try
         cmdParams(0) = "1"
         Try
