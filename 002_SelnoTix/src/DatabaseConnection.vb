@@ -648,6 +648,8 @@ Friend Class DatabaseConnection
         Dim str As String = query.ToUpper
         str = str.Replace(vbTab, " ")
         str = str.Replace(Environment.NewLine, " ")
+        str = str.Replace(vbCr, " ")
+        str = str.Replace(vbLf, " ")
         'Perform simple check for unwanted SQL commands in caller command text
         Dim KillCommands As New List(Of String)
         KillCommands.Add("UPDATE ")
@@ -655,6 +657,10 @@ Friend Class DatabaseConnection
         KillCommands.Add("DROP ")
         KillCommands.Add("CREATE ")
         KillCommands.Add("ALTER ")
+        KillCommands.Add("INSERT ")
+        KillCommands.Add("EXEC ")
+        KillCommands.Add("EXECUTE ")
+        KillCommands.Add("TRUNCATE ")
         Dim KillCommandIndexes As New List(Of Int32)
         For Each cmd In KillCommands
             'Loop through query and find each place the killword occurs
