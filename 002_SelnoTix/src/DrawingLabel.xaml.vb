@@ -85,8 +85,10 @@ Public Class DrawingLabel
 			Case ".DWG"
 				Source.UriSource = New Uri("/SelnoTix;component/Images/.DWG.BMP", UriKind.Relative)
 		End Select
-		Source.EndInit()
-		img.Source = Source
+		If Source.UriSource IsNot Nothing Then
+			Source.EndInit()
+			img.Source = Source
+		End If
 
 		' Assigned directly rather than bound, so later changes to ID or Description appear only
 		' if UpdateMyUi runs again.
