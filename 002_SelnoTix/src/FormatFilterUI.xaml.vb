@@ -18,8 +18,8 @@ Partial Public Class FormatFilterUI
     End Sub
 
     Private Sub RefreshDropDownList()
-        Me.cmbBox.Items.Clear()
         Dim val As String = Me.cmbBox.Text
+        Me.cmbBox.Items.Clear()
         Dim sqlCommand As String = $"SELECT DESCRIPTION FROM AUTONUMBER"
         If val <> "" Then
             sqlCommand = sqlCommand & $" WHERE DESCRIPTION LIKE '%{val.Replace("'", "''")}%'"
@@ -29,6 +29,7 @@ Partial Public Class FormatFilterUI
         For Each s As String In DBConnection.GetAllValues(sqlCommand)
             Me.cmbBox.Items.Add(s)
         Next
+        Me.cmbBox.Text = val
     End Sub
 
     Private Sub cmbBox_DropDownOpened(sender As Object, e As EventArgs) Handles cmbBox.DropDownOpened
