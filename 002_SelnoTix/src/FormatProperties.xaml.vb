@@ -1540,8 +1540,8 @@ Public Class FormatProperties
     ''' <summary>
     ''' Returns False for empty, whitespace-only or digit-free text, leaving newVal as the original
     ''' untrimmed text. On success, newVal is the digits parsed as Int64, so "007" gives "7" and "12
-    ''' 34" gives "1234"; "0" is also accepted. A digit run above Int64.MaxValue makes
-    ''' Convert.ToInt64 throw OverflowException, which is not caught here.
+    ''' 34" gives "1234"; "0" is also accepted. A digit run above Int64.MaxValue also returns
+    ''' False, leaving newVal as the original untrimmed text.
     ''' </summary>
     Private Function IsPositiveInteger(ByVal txtBlock As System.Windows.Controls.TextBox, ByRef newVal As String) As Boolean
         Dim strVal As String = txtBlock.Text
@@ -1557,7 +1557,9 @@ Public Class FormatProperties
         If JunkString.Length = 0 Then
             Return False
         Else
-            lngVal = Convert.ToInt64(JunkString)
+            If Not Int64.TryParse(JunkString, lngVal) Then
+                Return False
+            End If
             newVal = lngVal.ToString
             Log.Write(Now.ToString & " END IsPositiveInteger(" & strVal & "): TRUE: " & newVal)
             Return True
