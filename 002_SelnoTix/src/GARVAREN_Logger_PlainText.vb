@@ -22,9 +22,9 @@ Public Class GARVAREN_Logger_PlainText
         ' Any exception from opening or writing ends in the empty Catch, so a logging call
         ' does not throw to its caller. A line that fails to write is simply absent.
         Try
-            ' Encoding.ASCII turns every character outside 0–127 into '?', so accented names,
-            ' messages or parameters appear altered in the log.
-            Dim file = New StreamWriter(FullFileName, True, Encoding.ASCII)
+            ' UTF-8 without a byte order mark keeps accented names, messages and parameters
+            ' intact, and writes characters 0–127 exactly as ASCII does.
+            Dim file = New StreamWriter(FullFileName, True, New UTF8Encoding(False))
             file.WriteLine(msg)
             file.Close()
         Catch ex As Exception
