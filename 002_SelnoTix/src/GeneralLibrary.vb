@@ -39,7 +39,7 @@ Friend Class GeneralLibrary
                 CountCharacter += 1
             End If
         Next
-        SharedCode.Log.TraceStart("SelnoTix.GeneralLibrary", System.Reflection.MethodBase.GetCurrentMethod.ToString, myString & "|" & myChar.ToString & "|" & CountCharacter)
+        SharedCode.Log.TraceEnd("SelnoTix.GeneralLibrary", System.Reflection.MethodBase.GetCurrentMethod.ToString, myString & "|" & myChar.ToString & "|" & CountCharacter)
         Return CountCharacter
 
     End Function
@@ -50,7 +50,7 @@ Friend Class GeneralLibrary
         If i Mod 2 = 0 Then
             IsEven = True
         End If
-        SharedCode.Log.TraceStart("SelnoTix.GeneralLibrary", System.Reflection.MethodBase.GetCurrentMethod.ToString, i & "|" & IsEven.ToString)
+        SharedCode.Log.TraceEnd("SelnoTix.GeneralLibrary", System.Reflection.MethodBase.GetCurrentMethod.ToString, i & "|" & IsEven.ToString)
         Return IsEven
     End Function
 
