@@ -494,6 +494,16 @@ Partial Public Class Options
     End Sub
 
     Private Sub BackWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles BackWorker.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            Log.Write("Loading binders and formats failed: " & e.Error.ToString())
+            mySpinner.EndStoryboard()
+            MessageBox.Show("Binders and formats could not be loaded: " & e.Error.Message, "Options", MessageBoxButton.OK, MessageBoxImage.Error)
+            CloseWithoutChecking = True
+            CloseWithDupFormats = True
+            Me.Close()
+            Exit Sub
+        End If
+
         Log.Write("Loading binder combo boxes")
 
         ResetBinderComboBoxes()
