@@ -125,7 +125,7 @@ Friend Class ReserveNumbersVM
             ' back.
             RaiseEvent OkClicked(Me, NumberToReserve)
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
         End Try
     End Sub
 
@@ -156,8 +156,8 @@ Friend Class ReserveNumbersVM
     End Sub
 
     Private Sub ResetEndExample()
-        ' Example: a NumberVal of 100 with 5 to reserve builds the end example from 105.
-        Dim endNum = Format.NumberVal + NumberToReserve
+        ' Example: a NumberVal of 100 with 5 to reserve builds the end example from 104.
+        Dim endNum = Format.NumberVal + NumberToReserve - 1
         EndExample = UtilityMethods.GetPartNumber(Format.NumberFormat, endNum)
     End Sub
 #End Region
