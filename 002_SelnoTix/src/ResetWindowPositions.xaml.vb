@@ -69,7 +69,7 @@ Friend Class ResetWindowPositions
                     ' is rejected.
                     If _destFile = "" Then
                         IsValid = False
-                    ElseIf _destFile.Intersect(System.IO.Path.GetInvalidPathChars()).Any Or _
+                    ElseIf _destFile.Intersect(System.IO.Path.GetInvalidFileNameChars()).Any Or _
                         _destDir.Intersect(System.IO.Path.GetInvalidPathChars()).Any Then
                         IsValid = False
                     End If
