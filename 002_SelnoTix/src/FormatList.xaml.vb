@@ -453,7 +453,7 @@ Public Class FormatList
                 End If
             End If
         End If
-        Log.TraceStart(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, initialFormat.ToString)
+        Log.TraceEnd(Me.GetType.FullName, System.Reflection.MethodBase.GetCurrentMethod.ToString, initialFormat.ToString)
         Return initialFormat
     End Function
 
