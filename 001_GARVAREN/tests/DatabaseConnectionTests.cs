@@ -68,5 +68,7 @@ public class DatabaseConnectionTests
         Assert.True(db.IsQuerySafe("DESCRIPTION = 'please delete me'"));
         Assert.False(db.IsQuerySafe("1 = 1) DELETE FROM DOCUMENT WHERE (1 = 1"));
         Assert.False(db.IsQuerySafe("X = 'a' OR 1=1; drop table DOCUMENT"));
+        Assert.False(db.IsQuerySafe("1 = 1) INSERT INTO DOCUMENT (ID) VALUES (1"));
+        Assert.False(db.IsQuerySafe("1 = 1) DELETE\rFROM DOCUMENT WHERE (1 = 1"));
     }
 }
