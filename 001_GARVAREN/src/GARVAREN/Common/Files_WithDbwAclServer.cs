@@ -247,8 +247,14 @@ namespace GARVAREN.Common
                     if (okToCopy)
                     {
                         SharedCode.MyMwPdmApi.DisableWindowsSynch();
-                        returnValue = SharedCode.MyMwPdmApi.CopyFileUsingDbwAclServer(origFile, newFile);
-                        SharedCode.MyMwPdmApi.EnableWindowsSynch();
+                        try
+                        {
+                            returnValue = SharedCode.MyMwPdmApi.CopyFileUsingDbwAclServer(origFile, newFile);
+                        }
+                        finally
+                        {
+                            SharedCode.MyMwPdmApi.EnableWindowsSynch();
+                        }
                     }
                 }
 
