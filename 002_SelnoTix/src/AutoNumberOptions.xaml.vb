@@ -188,6 +188,13 @@ Partial Class AutoNumberOptions
     Private Sub OnBackgroundWorkerCompleted(sender As Object, e As EventArgs)
         Log.TraceStart(Me.GetType().FullName, Reflection.MethodBase.GetCurrentMethod().ToString)
 
+        ' A run that threw is reported, and the window shows what was done before it failed.
+        Dim workError As Exception = CType(e, RunWorkerCompletedEventArgs).Error
+        If Not IsNothing(workError) Then
+            Log.WriteError(workError, "Background process failed: " & vModel.CurrentBackgroundProcess.ToString, Me.GetType().FullName, Reflection.MethodBase.GetCurrentMethod().ToString)
+            MessageBox.Show(vModel.CurrentBackgroundProcess.ToString & " failed: " & workError.Message, "Options", MessageBoxButton.OK, MessageBoxImage.Error)
+        End If
+
         ' Panel handlers are attached only after the first Load, once the property panels hold
         ' data. If Load ran a second time, each handler would be attached again and every click
         ' would fire twice.
