@@ -261,17 +261,17 @@ Public Class GlobalOptions
                 Case 1 'always original
                     If comboAsmOpt3.SelectedIndex = 1 Then comboAsmOpt3.SelectedIndex = 0
                     cbiAsmOpt3Orig.Visibility = Visibility.Hidden
-                    ' AsmOpt3 is not read from comboAsmOpt3. It is 0 whenever a secondary action
-                    ' 1-3 is chosen and -1 otherwise.
-                    AsmOpt2 = 1 : AsmOpt3 = 0
+                    ' AsmOpt3 is read from comboAsmOpt3 once a clash with the secondary action is
+                    ' reset, and stays -1 when the secondary action is Prompt.
+                    AsmOpt2 = 1 : AsmOpt3 = comboAsmOpt3.SelectedIndex
                 Case 2 'always current
                     If comboAsmOpt3.SelectedIndex = 2 Then comboAsmOpt3.SelectedIndex = 0
                     cbiAsmOpt3Current.Visibility = Visibility.Hidden
-                    AsmOpt2 = 2 : AsmOpt3 = 0
+                    AsmOpt2 = 2 : AsmOpt3 = comboAsmOpt3.SelectedIndex
                 Case 3 'always categories
                     If comboAsmOpt3.SelectedIndex = 3 Then comboAsmOpt3.SelectedIndex = 0
                     cbiAsmOpt3Cats.Visibility = Visibility.Hidden
-                    AsmOpt2 = 3 : AsmOpt3 = 0
+                    AsmOpt2 = 3 : AsmOpt3 = comboAsmOpt3.SelectedIndex
             End Select
         End If
         '
